@@ -20,6 +20,9 @@ Partial Public Class MainForm
     End Sub
 
 
+    'Boolean variable to whether the program is in the loading or resizing state.
+    'If the program is in the loading state, the subroutines caused by changes of
+    'positions and size are not executed.
     Dim blnFormLoading = True
 
 

@@ -226,10 +226,10 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub serverBGWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles serverBGWorker.RunWorkerCompleted
-        ' Exits whenever the worker ends, for any reason. Application.Exit raises FormClosing
-        ' again, so the saves and the final player update in MainForm_FormClosing run a second
-        ' time.
-        Application.Exit()
+        ' Exits when the worker ends on its own. A worker cancelled by MainForm_FormClosing ends
+        ' while that close is under way, which then ends the program itself; closing again from
+        ' inside it would leave the message loop running.
+        If Not e.Cancelled Then Application.Exit()
     End Sub
 
     Private Sub ButtonUpdateList_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonUpdateList.Click
@@ -341,6 +341,8 @@ Partial Public Class MainForm
 
 
     End Sub
+
+    Private Delegate Sub delSetProgress(ByVal newValue As ListViewItem)
 
     'Listviewitem object changes property of the UI. Must be run in cross thread safe way.
     Private Sub SetProgress(ByVal newValue As ListViewItem)
@@ -678,6 +680,8 @@ Partial Public Class MainForm
         End With
 
     End Sub
+
+    Private Delegate Sub myDelegate()
 
     Private Sub SerialPort1_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
         ''invoking the updateTextBox delegate

@@ -586,6 +586,24 @@ Partial Public Class MainForm
       sw.Close()
    End Sub
 
+   ''' <summary>
+   ''' Adds to the EAS event list each event named in the [EVENTS] section of strFile that is not
+   ''' listed yet, as DataFile does for MXEASSettings.INI. blnLoaded tells whether the file was read.
+   ''' </summary>
+   Private Sub subLoadEvents(ByVal strFile As String, ByRef blnLoaded As Boolean)
+      blnLoaded = File.Exists(strFile)
+      If Not blnLoaded Then Exit Sub
+      Dim blnEvents As Boolean = False
+      For Each strLine As String In File.ReadAllLines(strFile)
+         If Trim(strLine).StartsWith("[") Then
+            blnEvents = (UCase(Trim(strLine)) = "[EVENTS]")
+         ElseIf blnEvents And InStr(strLine, "=") > 1 Then
+            Dim strEvent As String = Mid(strLine, 1, InStr(strLine, "=") - 1)
+            If Not lstEASEvents.Items.Contains(strEvent) Then lstEASEvents.Items.Add(strEvent)
+         End If
+      Next
+   End Sub
+
    Private Sub SaveEmailFile()
       Dim sFile As String
       Dim strKey As String
@@ -608,7 +626,7 @@ Partial Public Class MainForm
          subLoadEvents(ss, bLoaded)
 
          'Load AcceptableEvents
-         subLoadEvents(FolderApp & "\Events\Main.ini", bLoaded)
+         subLoadEvents(FolderApplication & "\Events\Main.ini", bLoaded)
 
          Dim strLine As String
          Dim sr As StreamReader

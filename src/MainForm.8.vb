@@ -3,11 +3,6 @@ Imports System.IO
 Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
-    'Boolean variable to whether the program is in the loading or resizing state.
-    'If the program is in the loading state, the subroutines caused by changes of
-    'positions and size are not executed.
-    Dim blnFormLoading As Boolean
-
     Private Function subGetSetNames(ByVal strSchedule As String) As String
 
         Dim strBuffer As String
@@ -734,5 +729,91 @@ Partial Public Class MainForm
             lblInstantCrawlResponse.Text = "All crawls successfully sent. See Activity Logs for details."
         End If
     End Sub
+
+    ''' <summary>
+    ''' Writes the crawl's settings file: its dwell in seconds and whether it is inverted.
+    ''' </summary>
+    Private Sub subSaveMXInstantCrawlInfo()
+        Dim settingsFile As New IniFile(MXInstantCrawlInst)
+        settingsFile.IniWriteValue("InstantCrawl", "Dwell", Trim(txtInstantCrawlDwell.Text))
+        settingsFile.IniWriteValue("InstantCrawl", "Invert", chkInvert.Checked.ToString)
+    End Sub
+
+    ''' <summary>
+    ''' Writes the command that the players carry out on the crawl, e.g. @START_INSTANT_CRAWL.
+    ''' </summary>
+    Private Sub subSaveMXInstantCrawlTxt(ByVal strCommand As String)
+        File.WriteAllText(MXInstantCrawlTxt, strCommand & vbCrLf)
+    End Sub
+
+    ''' <summary>
+    ''' Sends the crawl files to every player at or under objNode. A player that cannot be reached
+    ''' is reported in the activity log and in lblInstantCrawlResponse.
+    ''' </summary>
+    Public Sub subPushFileToPlayers(ByVal objNode As TreeNode)
+        Dim strAddress As String = strGetPlayerAddress(objNode)
+        If strAddress <> "" AndAlso Not blnPushCrawlFiles(strAddress) Then
+            lblInstantCrawlResponse.Text = "Error sending the crawl to " & strAddress & ". See Activity Logs for details."
+            lblInstantCrawlResponse.ForeColor = Color.Red
+        End If
+        For Each objChild As TreeNode In objNode.Nodes
+            subPushFileToPlayers(objChild)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Sends an alert from the dashboard as the crawl: the alert text and the status command go to
+    ''' the listed players at or under objNode, and each listed player gets "Success" or "Failure"
+    ''' in cllAlertPlayerStatus.
+    ''' </summary>
+    Public Sub subPushFileToPlayers(ByVal objNode As TreeNode, ByVal cllPlayers As List(Of String), ByVal strStatus As String, ByVal strAlert As String)
+        File.WriteAllText(MXInstantCrawlRTF, "{\rtf1\ansi " & Replace(Replace(Replace(strAlert, "\", "\\"), "{", "\{"), "}", "\}") & "\par}")
+        subSaveMXInstantCrawlInfo()
+        subSaveMXInstantCrawlTxt(strStatus)
+        subPushAlertToPlayers(objNode, cllPlayers)
+        For Each strPlayer As String In cllPlayers
+            If Not cllAlertPlayerStatus.ContainsKey(strPlayer) Then cllAlertPlayerStatus(strPlayer) = "Failure"
+        Next
+    End Sub
+
+    Private Sub subPushAlertToPlayers(ByVal objNode As TreeNode, ByVal cllPlayers As List(Of String))
+        Dim strAddress As String = strGetPlayerAddress(objNode)
+        If strAddress <> "" AndAlso cllPlayers.Contains(objNode.Text) Then
+            cllAlertPlayerStatus(objNode.Text) = IIf(blnPushCrawlFiles(strAddress), "Success", "Failure")
+        End If
+        For Each objChild As TreeNode In objNode.Nodes
+            subPushAlertToPlayers(objChild, cllPlayers)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The address of the player that objNode shows, or "" when it is not a player.
+    ''' </summary>
+    Private Function strGetPlayerAddress(ByVal objNode As TreeNode) As String
+        Dim nodeInfo As NetworkSubdivision = TryCast(objNode.Tag, NetworkSubdivision)
+        If nodeInfo Is Nothing Then Return ""
+        Dim playerInfo As MachineInformation = mainServerProcess.GetMachineInfo(nodeInfo)
+        If playerInfo.unitType <> MachineInformation.MachineType.Player Then Return ""
+        Return playerInfo.unitAddress
+    End Function
+
+    ''' <summary>
+    ''' Uploads the crawl's text, settings and command files into the player's Instant Crawl folder.
+    ''' </summary>
+    Private Function blnPushCrawlFiles(ByVal strAddress As String) As Boolean
+        ShowProgressMessage("Start sending the instant crawl to " & strAddress)
+        SaveLog("Start sending the instant crawl to " & strAddress, strEditorLog)
+        Dim clientFTP As New FTPclient(strAddress, FTPUserID, FTPPassword)
+        For Each strFile As String In New String() {MXInstantCrawlRTF, MXInstantCrawlInst, MXInstantCrawlTxt}
+            If Not clientFTP.Upload(strFile, "Instant Crawl\" & Path.GetFileName(strFile), 100000) Then
+                ShowProgressMessage("Error sending the instant crawl to this IP: " & strAddress)
+                SaveLog("Error sending the instant crawl to this IP: " & strAddress, strEditorLog)
+                Return False
+            End If
+        Next
+        ShowProgressMessage("Finished sending the instant crawl to " & strAddress)
+        SaveLog("Finished sending the instant crawl to " & strAddress, strEditorLog)
+        Return True
+    End Function
 
 End Class

@@ -315,9 +315,4 @@ Partial Public Class MainForm
     ''' </summary>
     Dim selectedNodeInfo As NetworkSubdivision
 
-    ''' <summary>
-    ''' Whether or not the form is loading.
-    ''' </summary>
-    Dim blnFormLoading As Boolean
-
 End Class

@@ -159,6 +159,7 @@ Friend Class ServerProcess
             If mNetworkStructure.RootDivision Is Nothing Then
                 mNetworkStructure.RootDivision = New NetworkSubdivision()
                 mNetworkStructure.RootDivision.Name = "Main Server"
+                mNetworkStructure.RootDivision.MachineID = mNetworkStructure.RootDivision.Name
                 Dim IpEntry As IPHostEntry = System.Net.Dns.GetHostEntry(System.Net.IPAddress.Loopback)
                 If IpEntry.AddressList.Length > 0 Then
                     mNetworkStructure.RootDivision.Server = New NetworkServer
@@ -1315,6 +1316,7 @@ Friend Class ServerProcess
                 Dim getMonitorControlstatusResponse As New GetMonitorControlResponseMessage
 
                 Call subMergeMonitorControls(getmonitorcontrolstatus.PlayerList.PlayerAlertList, getmonitorcontrolstatus.Filename)
+                HandleMessage = getMonitorControlstatusResponse
 
             ElseIf TypeOf sMessage Is GetLoginMessage Then
                 Call SaveLog("Get GetLoginMessage request")

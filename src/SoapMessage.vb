@@ -31,6 +31,14 @@ Public Class Message
         {"get_file_info", AddressOf GetFileInfoMessage.CreateFromXml},
         {"get_file_info_response", AddressOf GetFileInfoResponseMessage.CreateFromXml},
         {"get_screen_capture", AddressOf GetScreenCaptureMessage.CreateFromXml},
+        {"update_player_schedules", AddressOf GetUpdatePlayerMessage.CreateFromXml},
+        {"update_player_schedules_response", AddressOf GetUpdatePlayerResponseMessage.CreateFromXml},
+        {"send_player_alerts", AddressOf GetPlayerAlertMessage.CreateFromXml},
+        {"send_player_alerts_response", AddressOf GetPlayerAlertResponseMessage.CreateFromXml},
+        {"get_player_alert_status", AddressOf GetPlayerAlertStatusMessage.CreateFromXml},
+        {"get_player_alert_status_response", AddressOf GetPlayerAlertStatusResponseMessage.CreateFromXml},
+        {"send_monitor_control", AddressOf GetMonitorControlStatusMessage.CreateFromXml},
+        {"send_monitor_control_response", AddressOf GetMonitorControlResponseMessage.CreateFromXml},
         {"get_server_time", AddressOf GetServerTimeMessage.CreateFromXml},
         {"get_server_time_response", AddressOf GetServerTimeResponseMessage.CreateFromXml}}
 

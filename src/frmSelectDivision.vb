@@ -73,7 +73,7 @@ Public Class frmSelectDivision
 
         Dim nodTemp As System.Windows.Forms.TreeNode
         Dim strPlayerProcessID As String
-        Dim NetworkSubdivision As DalreNor.NetworkSubdivision
+        Dim NetworkSubdivision As NetworkSubdivision
 
         For Each nodTemp In tvPlayers.Nodes
             ' FullPath joins node texts with "\", so "Root\East" becomes the ID "Root.East".
@@ -129,7 +129,7 @@ Public Class frmSelectDivision
             nodSubdivisionToBeMoved = tvPlayers.SelectedNode
             Dim strMovedNodeID As String = nodSubdivisionToBeMoved.FullPath
             strMovedNodeID = strMovedNodeID.Replace("\", ".")
-            Dim NewParentNetworkSubdivision As DalreNor.NetworkSubdivision
+            Dim NewParentNetworkSubdivision As NetworkSubdivision
             NewParentNetworkSubdivision = objServerProcess.GetSubdivisionByID(strMovedNodeID)
 
             ' The main form's selected node is taken as the player being moved. A top-level node
@@ -137,7 +137,7 @@ Public Class frmSelectDivision
             Dim strOriginalParentID As String = objServerProcess.mMainForm.treeViewNetworkStructure.SelectedNode.Parent.FullPath
             strOriginalParentID = strOriginalParentID.Replace("\", ".")
 
-            Dim OriginalParentNetworkSubdivision As DalreNor.NetworkSubdivision
+            Dim OriginalParentNetworkSubdivision As NetworkSubdivision
             OriginalParentNetworkSubdivision = objServerProcess.GetSubdivisionByID(strOriginalParentID)
 
             ' Picking the division the player is already in skips every change and only closes the
@@ -147,7 +147,7 @@ Public Class frmSelectDivision
 
             Dim strCanvasPlayerID As String
             strCanvasPlayerID = Me.Text.Substring(4, Me.Text.IndexOf("To") - 4)
-            Dim NewSubdivision As DalreNor.NetworkSubdivision
+            Dim NewSubdivision As NetworkSubdivision
             NewSubdivision = objServerProcess.GetSubdivisionByID(Trim(strCanvasPlayerID))
 
             ' The new ID is the chosen division's path plus the player name: "Root.West" and
@@ -211,9 +211,9 @@ Public Class frmSelectDivision
 
     End Sub
 
-    Private Sub subAddPlayerToNetwork(ByVal objExistingSubdivision As DalreNor.NetworkSubdivision, ByVal strPlayerID As String)
+    Private Sub subAddPlayerToNetwork(ByVal objExistingSubdivision As NetworkSubdivision, ByVal strPlayerID As String)
 
-        Dim NewSubdivision As DalreNor.NetworkSubdivision = objServerProcess.subCopyNetworkSubdivision(objExistingSubdivision)
+        Dim NewSubdivision As NetworkSubdivision = objServerProcess.subCopyNetworkSubdivision(objExistingSubdivision)
 
         Dim newPlayerINI As MachineInformation
         Dim NewPlayerEASSettings As SubdivisionEASSettings
@@ -230,7 +230,7 @@ Public Class frmSelectDivision
         Application.DoEvents()
         newPlayerINI = objServerProcess.subAddPlayerINI(NewNode, False)
 
-        NewSubdivision.Player = New DalreNor.NetworkPlayer
+        NewSubdivision.Player = New NetworkPlayer
         NewSubdivision.Player.Address = newPlayerINI.IPAddress
         NewSubdivision.Address = newPlayerINI.IPAddress
         NewSubdivision.MachineID = strPlayerID
@@ -239,10 +239,10 @@ Public Class frmSelectDivision
         NewSubdivision.UpdateReady = newPlayerINI.UpdateReady
         NewSubdivision.UpdateTime = newPlayerINI.UpdateTime
         NewSubdivision.UploadFrequency = "1"
-        NewPlayerScheduleFile = New DalreNor.SubdivisionScheduleFile
+        NewPlayerScheduleFile = New SubdivisionScheduleFile
         NewPlayerScheduleFile.FileName = newPlayerINI.Schedule
         NewSubdivision.Schedule = objExistingSubdivision.Schedule
-        NewPlayerEASSettings = New DalreNor.SubdivisionEASSettings
+        NewPlayerEASSettings = New SubdivisionEASSettings
         ' The EAS flag is stored as the string "1" or "0".
         If newPlayerINI.EASAvailable = True Then
             NewPlayerEASSettings.Available = "1"

@@ -1,0 +1,26 @@
+Public Class ProgramStartTests
+    <Fact>
+    Public Sub StartsAnswersAndLeavesItsFilesWhenClosed()
+        Dim settings As String = Path.Combine(RunningProgram.StartupFolder, "Application", "Settings")
+        If File.Exists(Path.Combine(settings, "NetworkStructure.xml")) Then File.Delete(Path.Combine(settings, "NetworkStructure.xml"))
+        Dim program As New RunningProgram()
+
+        Dim reply As String = RunningProgram.Post("<GARVATRO:authenticate xmlns:GARVATRO=""http://www.dalrenor.com""/>")
+        Dim challenge As String = System.Text.RegularExpressions.Regex.Match(reply, "<GARVATRO:status>([0-9a-f]*)</GARVATRO:status>").Groups(1).Value
+        Assert.Equal(32, challenge.Length)
+        program.OnWindow(Sub()
+                             Assert.Equal("Main Server", program.Form.treeViewNetworkStructure.Nodes(0).Text)
+                             Assert.Equal("Main Server", DirectCast(program.Form.propPlayer.SelectedObject, MachineInformation).Name)
+                             Assert.Equal(7, program.Form.TabMainForm.TabPages.Count)
+                             Dim lobby As New NetworkSubdivision With {.Name = "Lobby", .MachineID = "Main Server.Lobby", .Address = "127.0.0.1"}
+                             lobby.Player = New NetworkPlayer With {.Address = "127.0.0.1"}
+                             ServerProcess.GetServerProcess().mNetworkStructure.RootDivision.Subdivisions.Add(lobby)
+                         End Sub)
+
+        program.Close()
+        Assert.True(File.Exists(Path.Combine(settings, "NetworkStructure.xml")))
+        Assert.True(File.Exists(Path.Combine(settings, "Settings.xml")))
+        Assert.Contains("<name>Lobby</name>", File.ReadAllText(Path.Combine(settings, "NetworkStructure.xml")))
+        Assert.Equal("127.0.0.1", New IniFile(Path.Combine(RunningProgram.StartupFolder, "Application", "EIZPlayer", "Lobby", "Main Server.Lobby.INI")).IniReadValue("Setting", "Address"))
+    End Sub
+End Class
