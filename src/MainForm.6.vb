@@ -270,6 +270,7 @@ Partial Public Class MainForm
         ' The file is parsed twice: once into a DataSet for the grid, and again as a DOM for the
         ' list view. The grid shows only the first inferred table.
         ds.ReadXml(xReader)
+        xReader.Close()
         DataGridView1.DataSource = ds.Tables(0)
         DataGridView1.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
 
@@ -404,6 +405,93 @@ Partial Public Class MainForm
         cmbDataBits.SelectedIndex = 3
         cmbStopBits.SelectedIndex = 0
         cmdMonitorDisconnect.Enabled = False
+    End Sub
+
+    ' A monitor command is written as text with these parts in braces: {CR} and {LF} for a
+    ' carriage return and a line feed, {0x1B} for a byte given in hex and {DELAY 500} for a pause
+    ' in milliseconds; any other text is sent as it is. The monitor library uses the same notation.
+
+    Private Sub cmdCommand_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCommand.Click
+        txtCommandString.Text &= txtCommand.Text
+    End Sub
+
+    Private Sub cmdHexValue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdHexValue.Click
+        txtCommandString.Text &= "{0x" & Trim(txtHexValue.Text) & "}"
+    End Sub
+
+    Private Sub cmdDelay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelay.Click
+        txtCommandString.Text &= "{DELAY " & CInt(updnDelay.Value) & "}"
+    End Sub
+
+    Private Sub cmdCarriageReturn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCarriageReturn.Click
+        txtCommandString.Text &= "{CR}"
+    End Sub
+
+    Private Sub cmdLineFeed_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLineFeed.Click
+        txtCommandString.Text &= "{LF}"
+    End Sub
+
+    Private Sub cmdClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClear.Click
+        txtCommandString.Clear()
+    End Sub
+
+    Private Sub txtCommandString_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtCommandString.TextChanged
+        ' The command being composed is the one the Test page sends.
+        txtTestCommandString.Text = txtCommandString.Text
+    End Sub
+
+    ''' <summary>
+    ''' Shows the selected monitor's command for the selected function: the value in the column of
+    ''' the monitor list whose title is the function's name.
+    ''' </summary>
+    Private Sub lvDefineMonitors_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvDefineMonitors.SelectedIndexChanged, cmbDefineFunction.SelectedIndexChanged
+        If lvDefineMonitors.SelectedItems.Count = 0 Then Exit Sub
+        For Each ch As ColumnHeader In lvDefineMonitors.Columns
+            If ch.Text = cmbDefineFunction.Text AndAlso ch.Index < lvDefineMonitors.SelectedItems(0).SubItems.Count Then
+                txtCommandString.Text = lvDefineMonitors.SelectedItems(0).SubItems(ch.Index).Text
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Writes the monitor library, as edited in the grid, back to Monitors.xml.
+    ''' </summary>
+    Private Sub cmdSaveData_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSaveData.Click
+        Dim dt As DataTable = TryCast(DataGridView1.DataSource, DataTable)
+        If dt Is Nothing Then Exit Sub
+        DataGridView1.EndEdit()
+        dt.DataSet.WriteXml(FolderSettings & "\Monitors.xml")
+    End Sub
+
+    ''' <summary>
+    ''' Sends the test command string to the monitor's serial port with the port settings of the
+    ''' Test page.
+    ''' </summary>
+    Private Sub cmdTestMonitor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdTestMonitor.Click
+        Try
+            Using port As New SerialPort(cmbCommPort.Text, CInt(cmbBaudRate.Text), CType([Enum].Parse(GetType(Parity), cmbParity.Text, True), Parity), CInt(cmbDataBits.Text))
+                If CInt(cmbStopBits.Text) = 2 Then port.StopBits = StopBits.Two
+                port.Open()
+                Dim strCommand As String = txtTestCommandString.Text
+                Dim intStart As Integer = 0
+                For Each token As RegularExpressions.Match In RegularExpressions.Regex.Matches(strCommand, "\{(CR|LF|0x([0-9A-Fa-f]{1,2})|DELAY (\d+))\}")
+                    port.Write(strCommand.Substring(intStart, token.Index - intStart))
+                    intStart = token.Index + token.Length
+                    If token.Groups(1).Value = "CR" Then
+                        port.Write(vbCr)
+                    ElseIf token.Groups(1).Value = "LF" Then
+                        port.Write(vbLf)
+                    ElseIf token.Groups(2).Success Then
+                        port.Write(New Byte() {Convert.ToByte(token.Groups(2).Value, 16)}, 0, 1)
+                    Else
+                        Threading.Thread.Sleep(CInt(token.Groups(3).Value))
+                    End If
+                Next
+                port.Write(strCommand.Substring(intStart))
+            End Using
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Test", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
     End Sub
 #End Region
 

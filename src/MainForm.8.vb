@@ -731,6 +731,40 @@ Partial Public Class MainForm
     End Sub
 
     ''' <summary>
+    ''' The counterpart of cmdSendInstantCrawl_Click: the stop command goes to every player.
+    ''' </summary>
+    Private Sub cmdStopInstantCrawl_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStopInstantCrawl.Click
+        lblInstantCrawlResponse.Text = "Stopping..."
+        lblInstantCrawlResponse.ForeColor = SystemColors.WindowText
+        Application.DoEvents()
+        rtbInstantCrawl.SaveFile(MXInstantCrawlRTF)
+        subSaveMXInstantCrawlInfo()
+        subSaveMXInstantCrawlTxt("@STOP_INSTANT_CRAWL") 'Deactivate Instant Crawl Bar
+        For Each objNode As TreeNode In treeViewNetworkStructure.Nodes
+            subPushFileToPlayers(objNode)
+        Next
+        If lblInstantCrawlResponse.Text = "Stopping..." Then
+            lblInstantCrawlResponse.Text = "All crawls successfully stopped. See Activity Logs for details."
+        End If
+    End Sub
+
+    Private Sub chkInvert_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkInvert.CheckedChanged
+        subSaveMXInstantCrawlInfo()
+    End Sub
+
+    Private Sub txtInstantCrawlDwell_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtInstantCrawlDwell.Leave
+        If Not IsNumeric(txtInstantCrawlDwell.Text) Then
+            MessageBox.Show("Please enter a number", "Invalid Input", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
+        subSaveMXInstantCrawlInfo()
+    End Sub
+
+    Private Sub rtbInstantCrawl_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rtbInstantCrawl.TextChanged
+        cmdApply.Enabled = True
+    End Sub
+
+    ''' <summary>
     ''' Writes the crawl's settings file: its dwell in seconds and whether it is inverted.
     ''' </summary>
     Private Sub subSaveMXInstantCrawlInfo()

@@ -1369,6 +1369,7 @@ Partial Public Class MainForm
         Me.lblDefineFunction.Name = "lblDefineFunction"
         Me.lblDefineFunction.Text = "Function"
         Me.cmbDefineFunction.Name = "cmbDefineFunction"
+        Me.cmbDefineFunction.Items.AddRange(New Object() {"PowerOn", "PowerOff"})
         Me.fraCommands.Name = "fraCommands"
         Me.fraCommands.Text = "Commands"
         Me.fraCommandString.Name = "fraCommandString"
@@ -1393,7 +1394,6 @@ Partial Public Class MainForm
         Me.lblValueType.Name = "lblValueType"
         Me.lblValueType.Text = "Value type"
         Me.cmbValueType.Name = "cmbValueType"
-        Me.cmbValueType.Items.AddRange(New Object() {"Hex", "ASCII"})
         Me.lblDelay.Name = "lblDelay"
         Me.lblDelay.Text = "Delay (ms)"
         Me.updnDelay.Name = "updnDelay"

@@ -15,12 +15,16 @@ Public Class FtpServer
     Private ReadOnly server As Process
 
     Public Sub New()
+        Me.New(User, Password)
+    End Sub
+
+    Friend Sub New(ByVal login As String, ByVal loginPassword As String)
         Directory.CreateDirectory(Root)
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Port = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
-        server = Process.Start(New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -w -d ""{1}"" -u {2} -P {3}", Port, Root, User, Password)) With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
+        server = Process.Start(New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -w -d ""{1}"" -u {2} -P {3}", Port, Root, login, loginPassword)) With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
         server.BeginErrorReadLine()
         server.BeginOutputReadLine()
         For i As Integer = 1 To 100
@@ -43,5 +47,6 @@ Public Class FtpServer
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not server.HasExited Then server.Kill()
         server.WaitForExit()
+        Directory.Delete(Root, True)
     End Sub
 End Class

@@ -1,5 +1,11 @@
 Public Class IniFileTests
+    Implements IDisposable
+
     Private ReadOnly path As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".INI")
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If File.Exists(path) Then File.Delete(path)
+    End Sub
 
     <Fact>
     Public Sub AbsentFileSectionOrKeyReadsEmpty()

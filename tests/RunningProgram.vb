@@ -8,19 +8,37 @@ Imports System.Threading
 ''' The program started as its Main starts it, on a thread of its own, with the test's working
 ''' folder as its startup folder; Close closes its window as a user does.
 ''' </summary>
-Friend Class RunningProgram
+Public Class RunningProgram
+    Implements IDisposable
+
     Public ReadOnly Form As MainForm
-    Private ReadOnly mainThread As Thread
+
+    ' Every start runs on the same thread, as the window's synchronization context stays with the
+    ' first thread that shows a window.
+    Private Shared mainThread As Thread
+    Private Shared ReadOnly startMain As New AutoResetEvent(False)
+    Private Shared ReadOnly mainEnded As New AutoResetEvent(False)
+
+    Private Shared Sub RunMainOnRequest()
+        Do
+            startMain.WaitOne()
+            ModFunctions.Main()
+            mainEnded.Set()
+        Loop
+    End Sub
 
     Public Sub New()
         GetType(ServerProcess).GetField("_thisInstance", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
-        mainThread = New Thread(AddressOf ModFunctions.Main)
-        mainThread.SetApartmentState(ApartmentState.STA)
-        mainThread.IsBackground = True
-        mainThread.Start()
+        If mainThread Is Nothing Then
+            mainThread = New Thread(AddressOf RunMainOnRequest)
+            mainThread.SetApartmentState(ApartmentState.STA)
+            mainThread.IsBackground = True
+            mainThread.Start()
+        End If
+        startMain.Set()
         Dim deadline As Date = Now.AddSeconds(60)
         While Now < deadline AndAlso Form Is Nothing
-            If Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).IsHandleCreated Then Form = TryCast(Application.OpenForms(0), MainForm)
+            If Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).IsHandleCreated AndAlso Not Application.OpenForms(0).IsDisposed Then Form = TryCast(Application.OpenForms(0), MainForm)
             Thread.Sleep(100)
         End While
         Assert.NotNull(Form)
@@ -60,8 +78,35 @@ Friend Class RunningProgram
         Form.Invoke(action)
     End Sub
 
+    ''' <summary>
+    ''' Raises an event of a control, e.g. "OnClick", on the window's thread, as the user's action
+    ''' does; the control need not be on a visible page.
+    ''' </summary>
+    Public Sub Raise(ByVal control As Object, ByVal onEvent As String)
+        OnWindow(Sub() control.GetType().GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {GetType(EventArgs)}, Nothing).Invoke(control, {EventArgs.Empty}))
+    End Sub
+
+    ''' <summary>
+    ''' Adds a player under the root server of the network and shows the tree again.
+    ''' </summary>
+    Public Function AddPlayer(ByVal name As String, ByVal address As String) As NetworkSubdivision
+        Dim server As ServerProcess = ServerProcess.GetServerProcess()
+        Dim player As New NetworkSubdivision With {.Name = name, .MachineID = server.mNetworkStructure.RootDivision.MachineID & "." & name, .Address = address}
+        player.Player = New NetworkPlayer With {.Address = address}
+        OnWindow(Sub()
+                     server.mNetworkStructure.RootDivision.Subdivisions.Add(player)
+                     server.LoadNetworkStructureInfo(Form.treeViewNetworkStructure, Form.ListViewGroups)
+                 End Sub)
+        Return player
+    End Function
+
     Public Sub Close()
+        If Form.IsDisposed Then Return
         Form.BeginInvoke(New Action(AddressOf Form.Close))
-        Assert.True(mainThread.Join(60000), "the program did not end")
+        Assert.True(mainEnded.WaitOne(60000), "the program did not end")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Close()
     End Sub
 End Class
