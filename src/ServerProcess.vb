@@ -877,6 +877,7 @@ Friend Class ServerProcess
         On Error Resume Next
 
         Call SaveLog("ServerProcess starts to run")
+        Call GetLocalMachineInfo()
 
         'Setting up the variables and objects
         mMainForm = TryCast(e.Argument, MainForm)

@@ -87,15 +87,18 @@ Public Class RunningProgram
     End Sub
 
     ''' <summary>
-    ''' Adds a player under the root server of the network and shows the tree again.
+    ''' Adds a player under the root server of the network, shows the tree again and writes the
+    ''' player's INI file, as adding a player on the window does.
     ''' </summary>
-    Public Function AddPlayer(ByVal name As String, ByVal address As String) As NetworkSubdivision
+    Public Function AddPlayer(ByVal name As String, ByVal address As String, Optional ByVal schedule As String = "") As NetworkSubdivision
         Dim server As ServerProcess = ServerProcess.GetServerProcess()
         Dim player As New NetworkSubdivision With {.Name = name, .MachineID = server.mNetworkStructure.RootDivision.MachineID & "." & name, .Address = address}
         player.Player = New NetworkPlayer With {.Address = address}
+        player.Schedule = New SubdivisionScheduleFile With {.FileName = schedule}
         OnWindow(Sub()
                      server.mNetworkStructure.RootDivision.Subdivisions.Add(player)
                      server.LoadNetworkStructureInfo(Form.treeViewNetworkStructure, Form.ListViewGroups)
+                     server.subCreatePlayerINI(player.MachineID)
                  End Sub)
         Return player
     End Function
