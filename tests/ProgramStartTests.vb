@@ -2,7 +2,6 @@ Public Class ProgramStartTests
     <Fact>
     Public Sub StartsAnswersAndLeavesItsFilesWhenClosed()
         Dim settings As String = Path.Combine(RunningProgram.StartupFolder, "Application", "Settings")
-        If File.Exists(Path.Combine(settings, "NetworkStructure.xml")) Then File.Delete(Path.Combine(settings, "NetworkStructure.xml"))
         Dim program As New RunningProgram()
 
         Dim reply As String = RunningProgram.Post("<GARVATRO:authenticate xmlns:GARVATRO=""http://www.dalrenor.com""/>")

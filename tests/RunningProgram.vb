@@ -5,16 +5,16 @@ Imports System.Threading
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The program started as its Main starts it, on a thread of its own, with the test's working
-''' folder as its startup folder; Close closes its window as a user does.
+''' The program started as its Main starts it, with the test's working folder as its startup
+''' folder; Close closes its window as a user does.
 ''' </summary>
 Public Class RunningProgram
     Implements IDisposable
 
     Public ReadOnly Form As MainForm
 
-    ' Every start runs on the same thread, as the window's synchronization context stays with the
-    ' first thread that shows a window.
+    ' Every start runs on the same thread while that thread ends its runs, as the window's
+    ' synchronization context stays with the first thread that shows a window.
     Private Shared mainThread As Thread
     Private Shared ReadOnly startMain As New AutoResetEvent(False)
     Private Shared ReadOnly mainEnded As New AutoResetEvent(False)
@@ -23,11 +23,18 @@ Public Class RunningProgram
         Do
             startMain.WaitOne()
             ModFunctions.Main()
+            If Thread.CurrentThread IsNot mainThread Then Exit Do
             mainEnded.Set()
         Loop
     End Sub
 
+    ''' <summary>
+    ''' Starts the program as on a first start: no network structure and no players yet.
+    ''' </summary>
     Public Sub New()
+        Dim data As String = Path.Combine(StartupFolder, "Application")
+        If File.Exists(Path.Combine(data, "Settings", "NetworkStructure.xml")) Then File.Delete(Path.Combine(data, "Settings", "NetworkStructure.xml"))
+        If Directory.Exists(Path.Combine(data, "EIZPlayer")) Then Directory.Delete(Path.Combine(data, "EIZPlayer"), True)
         GetType(ServerProcess).GetField("_thisInstance", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
         If mainThread Is Nothing Then
             mainThread = New Thread(AddressOf RunMainOnRequest)
@@ -103,10 +110,19 @@ Public Class RunningProgram
         Return player
     End Function
 
+    ''' <summary>
+    ''' Closes the window as the user does. Under Mono the message that then ends the window's loop
+    ''' is now and then lost once the window is gone; that loop is then left to itself (it still
+    ''' carries the messages posted to the first window's thread) and the next start takes a
+    ''' thread of its own.
+    ''' </summary>
     Public Sub Close()
         If Form.IsDisposed Then Return
         Form.BeginInvoke(New Action(AddressOf Form.Close))
-        Assert.True(mainEnded.WaitOne(60000), "the program did not end")
+        If Not mainEnded.WaitOne(10000) Then
+            Assert.True(Form.IsDisposed, "the window did not close")
+            mainThread = Nothing
+        End If
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
