@@ -16,6 +16,8 @@ Partial Public Class MainForm
 
     Private Sub propPlayer_PropertyValueChanged(ByVal s As Object, ByVal e As System.Windows.Forms.PropertyValueChangedEventArgs) Handles propPlayer.PropertyValueChanged
         Application.DoEvents()
+        ' Apply passes no event arguments: the change is then the grid's selected item.
+        If e Is Nothing Then e = New PropertyValueChangedEventArgs(propPlayer.SelectedGridItem, Nothing)
         Try
             Dim selNode As NetworkSubdivision
             propPlayer.Tag = "Editing"

@@ -489,7 +489,7 @@ Friend Class ServerProcess
 
         If arrID.Length = 2 Then
             objNetworkSubdivision.Subdivisions.Add(mSubdivision)
-            If mNetworkStructure.Levels.Item(1).ToString <> "Division 1" Then
+            If mNetworkStructure.Levels.Count < 2 OrElse mNetworkStructure.Levels.Item(1).ToString <> "Division 1" Then
                 mNetworkStructure.Levels.Add("Division 1")
             End If
             Call SaveNetworkStructureFile(FilePathNetworkStructure)

@@ -89,8 +89,46 @@ Public Class RunningProgram
     ''' Raises an event of a control, e.g. "OnClick", on the window's thread, as the user's action
     ''' does; the control need not be on a visible page.
     ''' </summary>
-    Public Sub Raise(ByVal control As Object, ByVal onEvent As String)
-        OnWindow(Sub() control.GetType().GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {GetType(EventArgs)}, Nothing).Invoke(control, {EventArgs.Empty}))
+    Public Sub Raise(ByVal control As Object, ByVal onEvent As String, Optional ByVal args As EventArgs = Nothing)
+        If args Is Nothing Then args = EventArgs.Empty
+        OnWindow(Sub() control.GetType().GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {args.GetType()}, Nothing).Invoke(control, {args}))
+    End Sub
+
+    ''' <summary>
+    ''' Runs action on the window's thread and answers, in order, the dialogs that it opens: a
+    ''' string is typed into an input box and confirmed, a DialogResult closes a message box, and an
+    ''' Action(Of Form) does what the user does on any other dialog.
+    ''' </summary>
+    Public Sub OnWindowAnswering(ByVal action As Action, ParamArray answers() As Object)
+        Dim running As IAsyncResult = Form.BeginInvoke(action)
+        For Each answer As Object In answers
+            Dim dialog As Form = Nothing
+            Dim deadline As Date = Now.AddSeconds(30)
+            While dialog Is Nothing AndAlso Now < deadline
+                Thread.Sleep(100)
+                OnWindow(Sub() dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot Form AndAlso f.Visible))
+            End While
+            Assert.True(dialog IsNot Nothing, "no dialog opened for the answer " & answer.ToString())
+            OnWindow(Sub()
+                         If TypeOf answer Is String Then
+                             dialog.Controls.OfType(Of TextBox)().First().Text = answer
+                             dialog.DialogResult = DialogResult.OK
+                         ElseIf TypeOf answer Is DialogResult Then
+                             dialog.DialogResult = answer
+                         Else
+                             CType(answer, Action(Of Form))(dialog)
+                         End If
+                     End Sub)
+            While Now < deadline AndAlso Not dialog.IsDisposed AndAlso dialog.Visible
+                Thread.Sleep(100)
+            End While
+        Next
+        If Not running.AsyncWaitHandle.WaitOne(60000) Then
+            Dim open As String = ""
+            OnWindow(Sub() open = String.Join(", ", Application.OpenForms.Cast(Of Form)().Select(Function(f) f.Text & ": " & String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))))
+            Assert.True(False, "the action did not end; open: " & open)
+        End If
+        Form.EndInvoke(running)
     End Sub
 
     ''' <summary>
