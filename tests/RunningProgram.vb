@@ -13,17 +13,18 @@ Public Class RunningProgram
 
     Public ReadOnly Form As MainForm
 
-    ' Every start runs on the same thread while that thread ends its runs, as the window's
-    ' synchronization context stays with the first thread that shows a window.
+    ' Every start runs on the same thread, as the window's synchronization context stays with the
+    ' first thread that shows a window.
     Private Shared mainThread As Thread
     Private Shared ReadOnly startMain As New AutoResetEvent(False)
     Private Shared ReadOnly mainEnded As New AutoResetEvent(False)
+    ' A control of the window's thread, to reach that thread once the window is gone.
+    Private quitter As Control
 
     Private Shared Sub RunMainOnRequest()
         Do
             startMain.WaitOne()
             ModFunctions.Main()
-            If Thread.CurrentThread IsNot mainThread Then Exit Do
             mainEnded.Set()
         Loop
     End Sub
@@ -49,6 +50,10 @@ Public Class RunningProgram
             Thread.Sleep(100)
         End While
         Assert.NotNull(Form)
+        OnWindow(Sub()
+                     quitter = New Control()
+                     Assert.NotEqual(IntPtr.Zero, quitter.Handle)
+                 End Sub)
         Assert.NotNull(Post("<GARVATRO:authenticate xmlns:GARVATRO=""http://www.dalrenor.com""/>"))
     End Sub
 
@@ -149,18 +154,26 @@ Public Class RunningProgram
     End Function
 
     ''' <summary>
-    ''' Closes the window as the user does. Under Mono the message that then ends the window's loop
-    ''' is now and then lost once the window is gone; that loop is then left to itself (it still
-    ''' carries the messages posted to the first window's thread) and the next start takes a
-    ''' thread of its own.
+    ''' Closes the window as the user does. Mono posts the message that ends the window's loop to
+    ''' the main window, and now and then that window is already gone: the loop then goes on. The
+    ''' message is then posted again without a main window, so that the thread's own queue takes it.
     ''' </summary>
     Public Sub Close()
         If Form.IsDisposed Then Return
         Form.BeginInvoke(New Action(AddressOf Form.Close))
-        If Not mainEnded.WaitOne(10000) Then
-            Assert.True(Form.IsDisposed, "the window did not close")
-            mainThread = Nothing
-        End If
+        Dim deadline As Date = Now.AddSeconds(30)
+        While Not Form.IsDisposed AndAlso Now < deadline
+            Thread.Sleep(100)
+        End While
+        Assert.True(Form.IsDisposed, "the window did not close")
+        If mainEnded.WaitOne(3000) Then Return
+        quitter.BeginInvoke(New Action(Sub()
+                                           Dim loopThread As Type = GetType(Application).GetNestedType("MWFThread", BindingFlags.NonPublic)
+                                           Dim current As Object = loopThread.GetProperty("Current", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+                                           CType(loopThread.GetProperty("Context", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(current), ApplicationContext).MainForm = Nothing
+                                           Application.ExitThread()
+                                       End Sub))
+        Assert.True(mainEnded.WaitOne(10000), "the window's loop did not end")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
