@@ -1,5 +1,3 @@
-Imports System.Threading
-
 Public Class MonitorControlTests
     Implements IClassFixture(Of RunningProgram)
 
@@ -60,30 +58,19 @@ Public Class MonitorControlTests
 
     <Fact>
     Public Sub TestCommandReachesTheSerialPort()
-        Dim link As String = Path.Combine(Path.GetTempPath(), "monitor-" & Guid.NewGuid().ToString("N"))
-        Using socat As Process = Process.Start(New ProcessStartInfo("socat", String.Format("pty,raw,echo=0,link={0}A pty,raw,echo=0,link={0}B", link)) With {.UseShellExecute = False})
-            Try
-                For i As Integer = 1 To 50
-                    If IO.File.Exists(link & "A") AndAlso IO.File.Exists(link & "B") Then Exit For
-                    Thread.Sleep(100)
-                Next
-                Using farEnd As New FileStream(link & "B", FileMode.Open, FileAccess.Read)
-                    program.OnWindow(Sub()
-                                         program.Form.cmbCommPort.Text = link & "A"
-                                         program.Form.txtTestCommandString.Text = "PWR{0x31}{CR}"
-                                     End Sub)
-                    program.Raise(program.Form.cmdTestMonitor, "OnClick")
-                    Dim received As New List(Of Byte)
-                    Dim buffer(15) As Byte
-                    While received.Count < 5
-                        Dim read As Integer = farEnd.Read(buffer, 0, buffer.Length)
-                        received.AddRange(buffer.Take(read))
-                    End While
-                    Assert.Equal(System.Text.Encoding.ASCII.GetBytes("PWR1" & vbCr), received.ToArray())
-                End Using
-            Finally
-                socat.Kill()
-            End Try
+        Using pair As New PtyPair(), farEnd As New FileStream(pair.Far, FileMode.Open, FileAccess.Read)
+            program.OnWindow(Sub()
+                                 program.Form.cmbCommPort.Text = pair.Near
+                                 program.Form.txtTestCommandString.Text = "PWR{0x31}{CR}"
+                             End Sub)
+            program.Raise(program.Form.cmdTestMonitor, "OnClick")
+            Dim received As New List(Of Byte)
+            Dim buffer(15) As Byte
+            While received.Count < 5
+                Dim read As Integer = farEnd.Read(buffer, 0, buffer.Length)
+                received.AddRange(buffer.Take(read))
+            End While
+            Assert.Equal(System.Text.Encoding.ASCII.GetBytes("PWR1" & vbCr), received.ToArray())
         End Using
     End Sub
 End Class

@@ -140,11 +140,12 @@ Public Class RunningProgram
     ''' Adds a player under the root server of the network, shows the tree again and writes the
     ''' player's INI file, as adding a player on the window does.
     ''' </summary>
-    Public Function AddPlayer(ByVal name As String, ByVal address As String, Optional ByVal schedule As String = "") As NetworkSubdivision
+    Public Function AddPlayer(ByVal name As String, ByVal address As String, Optional ByVal schedule As String = "", Optional ByVal eas As Boolean = False) As NetworkSubdivision
         Dim server As ServerProcess = ServerProcess.GetServerProcess()
         Dim player As New NetworkSubdivision With {.Name = name, .MachineID = server.mNetworkStructure.RootDivision.MachineID & "." & name, .Address = address}
         player.Player = New NetworkPlayer With {.Address = address}
         player.Schedule = New SubdivisionScheduleFile With {.FileName = schedule}
+        player.EASSettings = New SubdivisionEASSettings With {.Available = If(eas, "1", "0")}
         OnWindow(Sub()
                      server.mNetworkStructure.RootDivision.Subdivisions.Add(player)
                      server.LoadNetworkStructureInfo(Form.treeViewNetworkStructure, Form.ListViewGroups)
