@@ -27,9 +27,16 @@ Public Class FtpServer
         server = Process.Start(New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -w -d ""{1}"" -u {2} -P {3}", Port, Root, login, loginPassword)) With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
         server.BeginErrorReadLine()
         server.BeginOutputReadLine()
+        WaitUntilListening(Port)
+    End Sub
+
+    ''' <summary>
+    ''' Waits up to ten seconds for a server to take connections on port of this machine.
+    ''' </summary>
+    Friend Shared Sub WaitUntilListening(ByVal serverPort As Integer)
         For i As Integer = 1 To 100
             Try
-                Using client As New TcpClient("127.0.0.1", Port)
+                Using client As New TcpClient("127.0.0.1", serverPort)
                     Exit For
                 End Using
             Catch ex As SocketException

@@ -1,5 +1,3 @@
-Imports System.Net.Sockets
-
 ''' <summary>
 ''' A real SMTP server (Debian's python3-aiosmtpd) on this machine's port 25, keeping each message
 ''' it receives as a file of a new maildir folder.
@@ -14,15 +12,7 @@ Public Class MailSink
         server = Process.Start(New ProcessStartInfo("/usr/bin/python3", String.Format("-m aiosmtpd -n -l 127.0.0.1:25 -c aiosmtpd.handlers.Mailbox ""{0}""", Folder)) With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
         server.BeginErrorReadLine()
         server.BeginOutputReadLine()
-        For i As Integer = 1 To 100
-            Try
-                Using client As New TcpClient("127.0.0.1", 25)
-                    Exit For
-                End Using
-            Catch ex As SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
+        FtpServer.WaitUntilListening(25)
     End Sub
 
     ''' <summary>
