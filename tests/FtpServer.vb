@@ -18,13 +18,24 @@ Public Class FtpServer
         Me.New(User, Password)
     End Sub
 
-    Friend Sub New(ByVal login As String, ByVal loginPassword As String)
+    ''' <summary>
+    ''' A server that takes each login with the password after it, e.g. ("ann", "secret").
+    ''' </summary>
+    Friend Sub New(ParamArray loginsAndPasswords() As String)
         Directory.CreateDirectory(Root)
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Port = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
-        server = Process.Start(New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -w -d ""{1}"" -u {2} -P {3}", Port, Root, login, loginPassword)) With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
+        Dim script As String = "import sys" & vbLf &
+            "from pyftpdlib.authorizers import DummyAuthorizer" & vbLf &
+            "from pyftpdlib.handlers import FTPHandler" & vbLf &
+            "from pyftpdlib.servers import FTPServer" & vbLf &
+            "FTPHandler.authorizer = DummyAuthorizer()" & vbLf &
+            "for i in range(3, len(sys.argv), 2): FTPHandler.authorizer.add_user(sys.argv[i], sys.argv[i + 1], sys.argv[2], perm='elradfmwMT')" & vbLf &
+            "FTPServer(('127.0.0.1', int(sys.argv[1])), FTPHandler).serve_forever()"
+        Dim arguments As String = String.Join(" ", {"-c", script, Port.ToString(), Root}.Concat(loginsAndPasswords).Select(Function(a) """" & a.Replace("""", "\""") & """"))
+        server = Process.Start(New ProcessStartInfo("/usr/bin/python3", arguments) With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
         server.BeginErrorReadLine()
         server.BeginOutputReadLine()
         WaitUntilListening(Port)

@@ -155,6 +155,17 @@ Public Class RunningProgram
     End Function
 
     ''' <summary>
+    ''' Takes a player that AddPlayer added off the network again.
+    ''' </summary>
+    Public Sub RemovePlayer(ByVal player As NetworkSubdivision)
+        Dim server As ServerProcess = ServerProcess.GetServerProcess()
+        OnWindow(Sub()
+                     server.mNetworkStructure.RootDivision.Subdivisions.Remove(player)
+                     server.LoadNetworkStructureInfo(Form.treeViewNetworkStructure, Form.ListViewGroups)
+                 End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Closes the window as the user does. Mono posts the message that ends the window's loop to
     ''' the main window, and now and then that window is already gone: the loop then goes on. The
     ''' message is then posted again without a main window, so that the thread's own queue takes it.
