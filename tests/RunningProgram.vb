@@ -100,18 +100,21 @@ Public Class RunningProgram
     End Sub
 
     ''' <summary>
-    ''' Runs action on the window's thread and answers, in order, the dialogs that it opens: a
-    ''' string is typed into an input box and confirmed, a DialogResult closes a message box, and an
-    ''' Action(Of Form) does what the user does on any other dialog.
+    ''' Runs action on the window's thread and answers, in order, the dialogs that it opens, each
+    ''' answer going to the topmost dialog other than the one answered before: a string is typed
+    ''' into an input box and confirmed, a DialogResult closes a message box, and an Action(Of Form)
+    ''' does what the user does on any other dialog.
     ''' </summary>
     Public Sub OnWindowAnswering(ByVal action As Action, ParamArray answers() As Object)
         Dim running As IAsyncResult = Form.BeginInvoke(action)
+        Dim answered As Form = Nothing
+        Dim dialogs As New List(Of Form)
         For Each answer As Object In answers
             Dim dialog As Form = Nothing
             Dim deadline As Date = Now.AddSeconds(30)
             While dialog Is Nothing AndAlso Now < deadline
                 Thread.Sleep(100)
-                OnWindow(Sub() dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot Form AndAlso f.Visible))
+                OnWindow(Sub() dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f IsNot Form AndAlso f.Visible AndAlso f IsNot answered))
             End While
             Assert.True(dialog IsNot Nothing, "no dialog opened for the answer " & answer.ToString())
             OnWindow(Sub()
@@ -124,9 +127,8 @@ Public Class RunningProgram
                              CType(answer, Action(Of Form))(dialog)
                          End If
                      End Sub)
-            While Now < deadline AndAlso Not dialog.IsDisposed AndAlso dialog.Visible
-                Thread.Sleep(100)
-            End While
+            answered = dialog
+            dialogs.Add(dialog)
         Next
         If Not running.AsyncWaitHandle.WaitOne(60000) Then
             Dim open As String = ""
@@ -134,6 +136,8 @@ Public Class RunningProgram
             Assert.True(False, "the action did not end; open: " & open)
         End If
         Form.EndInvoke(running)
+        ' A dialog left to the finalizer takes Mono down when the test domain unloads.
+        OnWindow(Sub() dialogs.ForEach(Sub(dialog) dialog.Dispose()))
     End Sub
 
     ''' <summary>
