@@ -106,6 +106,11 @@ Public Class EasTests
             Assert.Contains(form.ListViewProcess.Items.Cast(Of ListViewItem)(), Function(item) item.SubItems(1).Text = "Finished sending the EASData.txt to " & alerted.Host)
             Assert.Equal("EVENT=TOR", File.ReadLines(FolderSettings & "\data.txt").First())
             Assert.Equal("TOR", form.txtSubject.Text)
+
+            program.OnWindow(Sub() form.chkInfinite.Checked = True)
+            Press(form.btnEASSend, DialogResult.OK)
+            Assert.Equal("9999", Received(alerted, "EASData.txt")(2))
+            Assert.Equal("", form.txtDwell.Text)
         End Using
     End Sub
 
