@@ -18,6 +18,8 @@ Public Class RunningProgram
     Private Shared mainThread As Thread
     Private Shared ReadOnly startMain As New AutoResetEvent(False)
     Private Shared ReadOnly mainEnded As New AutoResetEvent(False)
+    ' Mono's mark that a form has loaded and been shown; a dialog is answered only after that.
+    Private Shared ReadOnly shownRaised As FieldInfo = GetType(Form).GetField("shown_raised", BindingFlags.NonPublic Or BindingFlags.Instance)
     ' A control of the window's thread, to reach that thread once the window is gone.
     Private quitter As Control
 
@@ -114,7 +116,7 @@ Public Class RunningProgram
             Dim deadline As Date = Now.AddSeconds(30)
             While dialog Is Nothing AndAlso Now < deadline
                 Thread.Sleep(100)
-                OnWindow(Sub() dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f IsNot Form AndAlso f.Visible AndAlso f IsNot answered))
+                OnWindow(Sub() dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f IsNot Form AndAlso f.Visible AndAlso f IsNot answered AndAlso CBool(shownRaised.GetValue(f))))
             End While
             Assert.True(dialog IsNot Nothing, "no dialog opened for the answer " & answer.ToString())
             OnWindow(Sub()
