@@ -269,8 +269,8 @@ Public MustInherit Class SignedMessage
     End Sub
 
     Protected Overrides Sub WriteFields(ByVal xmlWriter As XmlWriter)
-        WriteField(xmlWriter, "username", Username)
-        WriteField(xmlWriter, "hash", Hash)
+        If Username IsNot Nothing Then WriteField(xmlWriter, "username", Username)
+        If Hash IsNot Nothing Then WriteField(xmlWriter, "hash", Hash)
     End Sub
 
     Protected Overrides Function ReadField(ByVal xmlReader As XmlReader) As Boolean

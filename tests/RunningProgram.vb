@@ -48,7 +48,9 @@ Public Class RunningProgram
         startMain.Set()
         Dim deadline As Date = Now.AddSeconds(60)
         While Now < deadline AndAlso Form Is Nothing
-            If Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).IsHandleCreated AndAlso Not Application.OpenForms(0).IsDisposed Then Form = TryCast(Application.OpenForms(0), MainForm)
+            ' Only a window that has been shown is taken: Mono marks the window's thread a little after
+            ' its handle, and an action sent before that would run on the test's thread.
+            If Application.OpenForms.Count > 0 AndAlso CBool(shownRaised.GetValue(Application.OpenForms(0))) AndAlso Not Application.OpenForms(0).IsDisposed Then Form = TryCast(Application.OpenForms(0), MainForm)
             Thread.Sleep(100)
         End While
         Assert.NotNull(Form)
