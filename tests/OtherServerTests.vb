@@ -81,6 +81,7 @@ Public Class OtherServerTests
         Dim deadline As Date = Now.AddSeconds(30)
         While Not listed AndAlso Now < deadline
             program.OnWindow(Sub() listed = program.Form.ListViewSetting.Items.Cast(Of ListViewItem)().Any(Function(item) item.SubItems(1).Text = "NetworkStructure.xml"))
+            If Not listed Then Threading.Thread.Sleep(100)
         End While
         Assert.True(listed)
     End Sub

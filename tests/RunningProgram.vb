@@ -145,8 +145,8 @@ Public Class RunningProgram
     End Sub
 
     ''' <summary>
-    ''' Adds a player under the root server of the network, shows the tree again and writes the
-    ''' player's INI file, as adding a player on the window does.
+    ''' Adds a player under the root server of the network and to its list of players, shows the
+    ''' tree again and writes the player's INI file, as adding a player on the window does.
     ''' </summary>
     Public Function AddPlayer(ByVal name As String, ByVal address As String, Optional ByVal schedule As String = "", Optional ByVal eas As Boolean = False) As NetworkSubdivision
         Dim server As ServerProcess = ServerProcess.GetServerProcess()
@@ -156,6 +156,7 @@ Public Class RunningProgram
         player.EASSettings = New SubdivisionEASSettings With {.Available = If(eas, "1", "0")}
         OnWindow(Sub()
                      server.mNetworkStructure.RootDivision.Subdivisions.Add(player)
+                     server.cllPlayers.Add(name)
                      server.LoadNetworkStructureInfo(Form.treeViewNetworkStructure, Form.ListViewGroups)
                      server.subCreatePlayerINI(player.MachineID)
                  End Sub)
@@ -169,6 +170,7 @@ Public Class RunningProgram
         Dim server As ServerProcess = ServerProcess.GetServerProcess()
         OnWindow(Sub()
                      server.mNetworkStructure.RootDivision.Subdivisions.Remove(player)
+                     server.cllPlayers.Remove(player.Name)
                      server.LoadNetworkStructureInfo(Form.treeViewNetworkStructure, Form.ListViewGroups)
                  End Sub)
     End Sub
