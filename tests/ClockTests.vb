@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' The window's clock: its every-second check of PlayersToUpdate.txt and its ten-minute jobs.
 ''' </summary>
@@ -13,24 +11,13 @@ Public Class ClockTests
         Me.program = program
     End Sub
 
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        Dim deadline As Date = Now.AddSeconds(30)
-        While Not condition() AndAlso Now < deadline
-            Threading.Thread.Sleep(200)
-        End While
-        Return condition()
-    End Function
-
     ''' <summary>
     ''' Selects the root, as the preview that the ten-minute tick refreshes first needs a selected
     ''' machine, and sets the clock's count to ten minutes.
     ''' </summary>
     Private Sub TenMinutesPass()
-        Dim tick As FieldInfo = GetType(MainForm).GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Single(Function(f) f.Name.EndsWith("$intTick") AndAlso f.FieldType Is GetType(Integer))
-        program.OnWindow(Sub()
-                             program.Form.treeViewNetworkStructure.SelectedNode = program.Form.treeViewNetworkStructure.Nodes(0)
-                             tick.SetValue(program.Form, 600)
-                         End Sub)
+        program.OnWindow(Sub() program.Form.treeViewNetworkStructure.SelectedNode = program.Form.treeViewNetworkStructure.Nodes(0))
+        program.SetClockCount(600)
     End Sub
 
     Private Shared Function Setting(ByVal player As NetworkSubdivision, ByVal key As String) As String
@@ -45,7 +32,7 @@ Public Class ClockTests
 
         File.WriteAllText(FolderSettings & "\PlayersToUpdate.txt", "")
 
-        Assert.True(WaitFor(Function() Not File.Exists(FolderSettings & "\PlayersToUpdate.txt") AndAlso Setting(scheduled, "UpdateReady") = "1"))
+        Assert.True(RunningProgram.WaitFor(Function() Not File.Exists(FolderSettings & "\PlayersToUpdate.txt") AndAlso Setting(scheduled, "UpdateReady") = "1"))
         Assert.Equal("0", Setting(unscheduled, "UpdateReady"))
     End Sub
 
@@ -59,7 +46,7 @@ Public Class ClockTests
         TenMinutesPass()
 
         Dim sensed As NetworkSubdivision = Nothing
-        Assert.True(WaitFor(Function()
+        Assert.True(RunningProgram.WaitFor(Function()
                                 program.OnWindow(Sub() sensed = server.mNetworkStructure.RootDivision.Subdivisions.FirstOrDefault(Function(s) s.Name = "Sensed"))
                                 Return sensed IsNot Nothing
                             End Function))
@@ -81,10 +68,10 @@ Public Class ClockTests
         TenMinutesPass()
 
         Dim merged As String = FolderEIZPlayer & "\Merged\Main.set"
-        Assert.True(WaitFor(Function() File.Exists(merged)))
+        Assert.True(RunningProgram.WaitFor(Function() File.Exists(merged)))
         Assert.Equal({"[Layer1]", "Layer=2", "Type=Video", "On=False", "Sunrise.mpg", "Old.mpg"}, File.ReadAllLines(merged))
-        Assert.True(WaitFor(Function() Setting(player, "UpdateReady") = "1"))
-        Assert.True(WaitFor(Function() File.ReadAllText(FilePathPlaylists).StartsWith("[System]")))
+        Assert.True(RunningProgram.WaitFor(Function() Setting(player, "UpdateReady") = "1"))
+        Assert.True(RunningProgram.WaitFor(Function() File.ReadAllText(FilePathPlaylists).StartsWith("[System]")))
         Assert.Contains("Name=Merged", File.ReadAllText(FilePathPlaylists))
         Assert.Contains("Name=Merged", File.ReadAllText(FolderWebData & "PlayerStatus.ini"))
     End Sub

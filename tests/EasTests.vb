@@ -73,15 +73,8 @@ Public Class EasTests
     ''' </summary>
     Private Sub Receive(ByVal pair As PtyPair, ByVal text As String)
         pair.Write(text)
-        WaitFor(Function() form.SerialPort1.BytesToRead >= text.Length)
+        RunningProgram.WaitFor(Function() form.SerialPort1.BytesToRead >= text.Length)
         program.OnWindow(AddressOf form.updateTextBox)
-    End Sub
-
-    Private Shared Sub WaitFor(ByVal condition As Func(Of Boolean))
-        Dim deadline As Date = Now.AddSeconds(30)
-        While Not condition() AndAlso Now < deadline
-            Threading.Thread.Sleep(200)
-        End While
     End Sub
 
     <Fact>
@@ -172,7 +165,7 @@ Public Class EasTests
                 Receive(pair, "@begin,91;")
                 Assert.Equal("@begin,91;", form.txtDataRecieved.Text)
                 Receive(pair, "@queue off;")
-                WaitFor(Function() form.txtDataRecieved.Text = "")
+                RunningProgram.WaitFor(Function() form.txtDataRecieved.Text = "")
                 Assert.Equal("", form.txtDataRecieved.Text)
                 Assert.Single(form.ListViewProcess.Items.Cast(Of ListViewItem)(), Function(item) item.SubItems(1).Text = "Completed sending EAS serial data to all divisions.")
             Finally
@@ -191,7 +184,7 @@ Public Class EasTests
             Connect(pair)
             Try
                 File.WriteAllLines(FolderSettings & "\EASData.txt", {Alert, "TORNADO WARNING FOR TEST COUNTY", "60"})
-                WaitFor(Function() Not File.Exists(FolderSettings & "\EASData.txt"))
+                RunningProgram.WaitFor(Function() Not File.Exists(FolderSettings & "\EASData.txt"))
                 Assert.Equal({Alert, "TORNADO WARNING FOR TEST COUNTY", "60"}, Received(alerted, "EASData.txt"))
 
                 File.WriteAllText(FolderSettings & "\EASStop.txt", "Warning lifted")

@@ -1,7 +1,6 @@
 Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Text.RegularExpressions
-Imports System.Threading
 
 ''' <summary>
 ''' The program with this machine's Machine.xml, the web data folder and a user made as the Users
@@ -60,14 +59,6 @@ Public Class HttpServiceTests
         Return "<GARVATRO:username>" & ServiceFixture.User & "</GARVATRO:username><GARVATRO:hash>" & hash & "</GARVATRO:hash>"
     End Function
 
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        For i As Integer = 1 To 100
-            If condition() Then Return True
-            Thread.Sleep(100)
-        Next
-        Return False
-    End Function
-
     <Fact>
     Public Sub AuthenticateGivesAFreshChallenge()
         Dim first As String = Field(RunningProgram.Post("<GARVATRO:authenticate " & G & "/>"), "status")
@@ -105,7 +96,7 @@ Public Class HttpServiceTests
         Assert.Contains("set_network_structure_response", reply)
         Assert.Equal(before, File.ReadAllText(Path.Combine(settings, "NetworkStructure.bak.xml")))
         Assert.Contains("<name>Annex</name>", File.ReadAllText(Path.Combine(settings, "NetworkStructure.xml")))
-        Assert.True(WaitFor(Function() program.Form.GetNode("Annex", program.Form.treeViewNetworkStructure.Nodes) IsNot Nothing))
+        Assert.True(RunningProgram.WaitFor(Function() program.Form.GetNode("Annex", program.Form.treeViewNetworkStructure.Nodes) IsNot Nothing))
     End Sub
 
     <Fact>
@@ -119,7 +110,7 @@ Public Class HttpServiceTests
         Dim reply As String = RunningProgram.Post("<GARVATRO:push_player_log " & G & "><GARVATRO:log>P7 @@ Now playing Intro.mpg</GARVATRO:log></GARVATRO:push_player_log>")
         Assert.Equal("Received log message", Field(reply, "status"))
         Assert.Contains("Now playing Intro.mpg", File.ReadAllText(Path.Combine(FolderLogs, "Log_P7.txt")))
-        Assert.True(WaitFor(Function() program.Form.ListViewProcess.Items.Cast(Of ListViewItem).Any(Function(i) i.SubItems(1).Text = "Get player log message - P7 @@ Now playing Intro.mpg")))
+        Assert.True(RunningProgram.WaitFor(Function() program.Form.ListViewProcess.Items.Cast(Of ListViewItem).Any(Function(i) i.SubItems(1).Text = "Get player log message - P7 @@ Now playing Intro.mpg")))
     End Sub
 
     <Fact>
@@ -132,8 +123,8 @@ Public Class HttpServiceTests
         Dim reply As String = RunningProgram.Post("<GARVATRO:update_player_schedules " & G & "><GARVATRO:username>ann</GARVATRO:username><GARVATRO:hash>x</GARVATRO:hash><player>Main Server.Hall</player></GARVATRO:update_player_schedules>")
         Assert.Contains("update_player_schedules_response", reply)
         Dim ini As New IniFile(Path.Combine(FolderEIZPlayer, "Hall", "Main Server.Hall.INI"))
-        Assert.True(WaitFor(Function() ini.IniReadValue("Setting", "UpdateReady") = "1"))
-        Assert.True(WaitFor(Function() File.Exists(statusFile)))
+        Assert.True(RunningProgram.WaitFor(Function() ini.IniReadValue("Setting", "UpdateReady") = "1"))
+        Assert.True(RunningProgram.WaitFor(Function() File.Exists(statusFile)))
     End Sub
 
     <Fact>

@@ -21,14 +21,12 @@ Public Class OtherServerTests
         program.Raise(program.Form.ButtonConnectServer, "OnClick")
     End Sub
 
-    Private Sub WaitForProgress(ByVal message As String)
+    Private Sub WaitForRow(ByVal list As ListView, ByVal text As String)
         Dim shown As Boolean = False
-        Dim deadline As Date = Now.AddSeconds(30)
-        While Not shown AndAlso Now < deadline
-            program.OnWindow(Sub() shown = program.Form.ListViewProcess.Items.Cast(Of ListViewItem)().Any(Function(item) item.SubItems(1).Text = message))
-            If Not shown Then Threading.Thread.Sleep(100)
-        End While
-        Assert.True(shown, "not shown: " & message)
+        Assert.True(RunningProgram.WaitFor(Function()
+                                               program.OnWindow(Sub() shown = list.Items.Cast(Of ListViewItem)().Any(Function(item) item.SubItems(1).Text = text))
+                                               Return shown
+                                           End Function), "not shown: " & text)
     End Sub
 
     Private Function Logged(ByVal line As String) As Integer
@@ -61,7 +59,7 @@ Public Class OtherServerTests
     Public Sub APushedLogMessageReachesTheActivityLog()
         Send(2)
 
-        WaitForProgress("Get player log message - " & server.mLocalMachine.unitID & " @@ Current display media - Spider.mpg")
+        WaitForRow(program.Form.ListViewProcess, "Get player log message - " & server.mLocalMachine.unitID & " @@ Current display media - Spider.mpg")
     End Sub
 
     <Fact>
@@ -75,15 +73,9 @@ Public Class OtherServerTests
         Dim saved As New XmlDocument()
         saved.Load(FilePathNetworkStructure)
         Assert.NotNull(saved.SelectSingleNode("//subdivision[machine_id='" & player.MachineID & "']"))
-        WaitForProgress("Get new NetworkStructure from remote unit, update treeview")
+        WaitForRow(program.Form.ListViewProcess, "Get new NetworkStructure from remote unit, update treeview")
         ' The file lists are shown again last; the window is closed only after that.
-        Dim listed As Boolean = False
-        Dim deadline As Date = Now.AddSeconds(30)
-        While Not listed AndAlso Now < deadline
-            program.OnWindow(Sub() listed = program.Form.ListViewSetting.Items.Cast(Of ListViewItem)().Any(Function(item) item.SubItems(1).Text = "NetworkStructure.xml"))
-            If Not listed Then Threading.Thread.Sleep(100)
-        End While
-        Assert.True(listed)
+        WaitForRow(program.Form.ListViewSetting, "NetworkStructure.xml")
     End Sub
 End Class
 

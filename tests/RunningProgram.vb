@@ -88,6 +88,25 @@ Public Class RunningProgram
     End Function
 
     ''' <summary>
+    ''' Waits up to thirty seconds for condition to hold; whether it holds.
+    ''' </summary>
+    Public Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To 300
+            If condition() Then Return True
+            Thread.Sleep(100)
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Sets the count of the window's clock (RunClock_Tick's static count, a tick a second).
+    ''' </summary>
+    Public Sub SetClockCount(ByVal ticks As Integer)
+        Dim tick As FieldInfo = GetType(MainForm).GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Single(Function(f) f.Name.EndsWith("$intTick") AndAlso f.FieldType Is GetType(Integer))
+        OnWindow(Sub() tick.SetValue(Form, ticks))
+    End Sub
+
+    ''' <summary>
     ''' Runs action on the window's thread, as the window's own events do.
     ''' </summary>
     Public Sub OnWindow(ByVal action As Action)

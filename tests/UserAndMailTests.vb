@@ -185,8 +185,7 @@ Public Class UserAndMailTests
                              End Sub)
             program.Raise(form.updnEmail, "OnLeave")
             ' The clock sweeps every 1000 ticks per overdue minute; its count is set to that.
-            Dim tick As FieldInfo = GetType(MainForm).GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Single(Function(f) f.Name.EndsWith("$intTick") AndAlso f.FieldType Is GetType(Integer))
-            program.OnWindow(Sub() tick.SetValue(form, 30000))
+            program.SetClockCount(30000)
 
             Dim notice As String = mail.Messages(1).Single()
             Assert.Contains("Subject: Player Response Overdue" & vbLf, notice)
