@@ -203,7 +203,7 @@ Partial Public Class MainForm
                   'All the child folders are time folders, one level down
                   'the down level folders are event list folder
                   'bottom level are thumbnails
-                  CurrentFolder = FolderEIZPlayer & "\" & selPlayer.Name & "\" & selPlayer.MachineID & ".ini"
+                  CurrentFolder = FolderEIZPlayer & "\" & selPlayer.Name & "\" & selPlayer.MachineID & ".INI"
                   If File.Exists(CurrentFolder) Then
                      Dim datFileModifiedTime As DateTime = File.GetLastWriteTime(CurrentFolder)
                      ' Today is midnight, so TotalMinutes is the minutes since midnight of the

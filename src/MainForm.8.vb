@@ -186,7 +186,7 @@ Partial Public Class MainForm
             Dim subSubdivisionScheduleFile As SubdivisionScheduleFile
             Dim subSubdivisionEASSettings As SubdivisionEASSettings
 
-            objSelectedNode = treeViewNetworkStructure.GetNodeAt(e.X, e.Y)
+            objSelectedNode = treeViewNetworkStructure.SelectedNode
             If objSelectedNode Is Nothing Then Exit Sub
             treeViewNetworkStructure.SelectedNode = objSelectedNode
             If selectedNodeInfo.Name Is mainServerProcess.mNetworkStructure.RootDivision.Name Then
@@ -254,7 +254,7 @@ Partial Public Class MainForm
             Dim subSubdivisionScheduleFile As SubdivisionScheduleFile
             Dim NewNode As TreeNode
 
-            objSelectedNode = treeViewNetworkStructure.GetNodeAt(e.X, e.Y)
+            objSelectedNode = treeViewNetworkStructure.SelectedNode
             If objSelectedNode Is Nothing Then Exit Sub
             treeViewNetworkStructure.SelectedNode = objSelectedNode
             If selectedNodeInfo.Name Is mainServerProcess.mNetworkStructure.RootDivision.Name Then

@@ -1169,7 +1169,7 @@ Partial Public Class MainForm
         Me.Button2.Name = "Button2"
         Me.Button2.Text = "Upload file"
         Me.Button3.Name = "Button3"
-        Me.Button3.Text = "Download folder"
+        Me.Button3.Text = "Write message XML"
         Me.Button4.Name = "Button4"
         Me.Button4.Text = "Button4"
         Me.Button5.Name = "Button5"

@@ -663,7 +663,7 @@ Friend Class ServerProcess
                 If sub1.Name = mChildSubdivision.Name Then
                     Dim iIndex As Integer
                     iIndex = objParentDivision.Subdivisions.IndexOf(mChildSubdivision)
-                    If iIndex > 0 And iIndex < objParentDivision.Subdivisions.Count - 1 Then
+                    If Not (iIndex = 0 And index = -1) And Not (iIndex = objParentDivision.Subdivisions.Count - 1 And index = 1) Then
 
                         objParentDivision.Subdivisions.Remove(mChildSubdivision)
                         objParentDivision.Subdivisions.Insert(iIndex + index, mChildSubdivision)
@@ -1523,7 +1523,7 @@ Friend Class ServerProcess
     End Sub
     Public Function strValidation(ByVal strUserName As String, ByVal strPassword As String) As String
         Dim strReturn As String = "Failure"
-        Dim strUserPath As String = FolderWebData & "UserLogin.ini"
+        Dim strUserPath As String = FolderWebData & "Userlogin.ini"
         Dim login As New IniFile(strUserPath)
 
         TextToDecrypt = login.IniReadValue(strUserName, "UserPwd")

@@ -2,22 +2,25 @@
 ''' The window's clock: its every-second check of PlayersToUpdate.txt and its ten-minute jobs.
 ''' </summary>
 Public Class ClockTests
-    Implements IClassFixture(Of RunningProgram)
+    Implements IDisposable
 
-    Private ReadOnly program As RunningProgram
+    ' Each test has a program of its own: the clock's jobs reload the network structure under the
+    ' tree and keep the players that they find.
+    Private ReadOnly program As New RunningProgram()
     Private ReadOnly server As ServerProcess = ServerProcess.GetServerProcess()
 
-    Public Sub New(ByVal program As RunningProgram)
-        Me.program = program
+    Public Sub Dispose() Implements IDisposable.Dispose
+        program.Close()
     End Sub
 
     ''' <summary>
     ''' Selects the root, as the preview that the ten-minute tick refreshes first needs a selected
-    ''' machine, and sets the clock's count to ten minutes.
+    ''' machine, sets the clock's count to ten minutes and waits for that tick to end.
     ''' </summary>
     Private Sub TenMinutesPass()
         program.OnWindow(Sub() program.Form.treeViewNetworkStructure.SelectedNode = program.Form.treeViewNetworkStructure.Nodes(0))
-        program.SetClockCount(600)
+        program.ClockCount = 600
+        Assert.True(RunningProgram.WaitFor(Function() program.ClockCount > 600))
     End Sub
 
     Private Shared Function Setting(ByVal player As NetworkSubdivision, ByVal key As String) As String
@@ -74,5 +77,28 @@ Public Class ClockTests
         Assert.True(RunningProgram.WaitFor(Function() File.ReadAllText(FilePathPlaylists).StartsWith("[System]")))
         Assert.Contains("Name=Merged", File.ReadAllText(FilePathPlaylists))
         Assert.Contains("Name=Merged", File.ReadAllText(FolderWebData & "PlayerStatus.ini"))
+    End Sub
+
+    <Fact>
+    Public Sub AShufflePlaylistIsMergedInRandomOrderAtTheTenMinuteTick()
+        Dim player As NetworkSubdivision = program.AddPlayer("Shuffled", "127.0.0.1", "Night.sch")
+        File.WriteAllText(FolderSchedules & "\Night.sch", "20:00,Late.set" & vbCrLf)
+        File.WriteAllText(FolderSets & "\Late.set", "[Layer1]" & vbCrLf & "Layer=3" & vbCrLf & "On=False" & vbCrLf & "Old.mpg" & vbCrLf)
+        Directory.CreateDirectory(FolderPlaylists & "\Evening")
+        File.WriteAllText(FolderPlaylists & "\Evening\Evening.set", "[Layer1]" & vbCrLf & "Layer=3" & vbCrLf & "On=True" & vbCrLf & "Dusk.mpg" & vbCrLf & "Stars.mpg" & vbCrLf)
+        program.OnWindow(Sub() player.Playlists = New SubdivisionPlaylists With {.Playlists = "Evening", .CurrentPlaylist = "Evening", .Shuffle = True})
+        ' Merged while the player's settings were written today within its upload frequency's minutes
+        ' after midnight: 1440 is the whole day.
+        Dim settings As New IniFile(FolderEIZPlayer & "\Shuffled\" & player.MachineID & ".INI")
+        settings.IniWriteValue("Setting", "UploadFrequency", "1440")
+
+        TenMinutesPass()
+
+        Dim merged As String = FolderEIZPlayer & "\Shuffled\Late.set"
+        Assert.True(RunningProgram.WaitFor(Function() File.Exists(merged)))
+        Dim lines As String() = File.ReadAllLines(merged)
+        Assert.Equal({"[Layer1]", "Layer=3", "On=False", "Old.mpg"}, lines.Take(3).Concat(lines.Skip(5)))
+        Assert.Equal({"Dusk.mpg", "Stars.mpg"}, lines.Skip(3).Take(2).OrderBy(Function(line) line))
+        Assert.True(RunningProgram.WaitFor(Function() Setting(player, "UpdateReady") = "1"))
     End Sub
 End Class

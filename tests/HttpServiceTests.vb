@@ -18,7 +18,6 @@ Public Class ServiceFixture
         Directory.CreateDirectory(settings)
         File.WriteAllText(Path.Combine(settings, "Machine.xml"), "<Local_Machine><ID>Main Server.Kiosk</ID><Type>Player</Type><Address>127.0.0.1</Address></Local_Machine>")
         Program = New RunningProgram()
-        Directory.CreateDirectory(FolderWebData)
         TextToEncrypt = Password
         encrypt()
         Dim users As New IniFile(FolderWebData & "Userlogin.ini")
@@ -145,10 +144,18 @@ Public Class HttpServiceTests
     End Sub
 
     <Fact>
-    Public Sub LoginChecksTheStoredPassword()
-        Dim login As String = "<GARVATRO:login " & G & "><GARVATRO:username>ann</GARVATRO:username><GARVATRO:password>{0}</GARVATRO:password></GARVATRO:login>"
-        Assert.Equal("Success", Field(RunningProgram.Post(String.Format(login, ServiceFixture.Password)), "status"))
-        Assert.Equal("Failure", Field(RunningProgram.Post(String.Format(login, "secret7")), "status"))
+    Public Sub LoginChecksEachUsersOwnPassword()
+        TextToEncrypt = "Bob9"
+        encrypt()
+        Dim users As New IniFile(FolderWebData & "Userlogin.ini")
+        users.IniWriteValue("bob", "UserName", "bob")
+        users.IniWriteValue("bob", "UserPwd", encrypted)
+        Dim login As Func(Of String, String, String) = Function(user, password) Field(RunningProgram.Post("<GARVATRO:login " & G & "><GARVATRO:username>" & user & "</GARVATRO:username><GARVATRO:password>" & password & "</GARVATRO:password></GARVATRO:login>"), "status")
+
+        Assert.Equal("Success", login(ServiceFixture.User, ServiceFixture.Password))
+        Assert.Equal("Success", login("bob", "Bob9"))
+        Assert.Equal("Failure", login(ServiceFixture.User, "Bob9"))
+        Assert.Equal("Failure", login("bob", ServiceFixture.Password))
     End Sub
 
     <Fact>

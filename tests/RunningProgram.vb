@@ -38,6 +38,8 @@ Public Class RunningProgram
         Dim data As String = Path.Combine(StartupFolder, "Application")
         If File.Exists(Path.Combine(data, "Settings", "NetworkStructure.xml")) Then File.Delete(Path.Combine(data, "Settings", "NetworkStructure.xml"))
         If Directory.Exists(Path.Combine(data, "EIZPlayer")) Then Directory.Delete(Path.Combine(data, "EIZPlayer"), True)
+        ' The web dashboard, whose data folder the program writes to, is installed on this machine.
+        Directory.CreateDirectory(Path.Combine(Path.GetPathRoot(StartupFolder), "Inetpub", "wwwroot", "tmlive", "Data"))
         GetType(ServerProcess).GetField("_thisInstance", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
         If mainThread Is Nothing Then
             mainThread = New Thread(AddressOf RunMainOnRequest)
@@ -59,6 +61,9 @@ Public Class RunningProgram
                      Assert.NotEqual(IntPtr.Zero, quitter.Handle)
                  End Sub)
         Assert.NotNull(Post("<GARVATRO:authenticate xmlns:GARVATRO=""http://www.dalrenor.com""/>"))
+        ' The clock's first tick fills the tree's images and runs its ten-minute jobs, letting other
+        ' events run inside it: a test acts once it has ended.
+        Assert.True(WaitFor(Function() ClockCount > 0))
     End Sub
 
     Public Shared ReadOnly Property StartupFolder As String
@@ -99,12 +104,19 @@ Public Class RunningProgram
     End Function
 
     ''' <summary>
-    ''' Sets the count of the window's clock (RunClock_Tick's static count, a tick a second).
+    ''' The count of the window's clock (RunClock_Tick's static count, a tick a second), which goes up
+    ''' as each tick ends.
     ''' </summary>
-    Public Sub SetClockCount(ByVal ticks As Integer)
-        Dim tick As FieldInfo = GetType(MainForm).GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Single(Function(f) f.Name.EndsWith("$intTick") AndAlso f.FieldType Is GetType(Integer))
-        OnWindow(Sub() tick.SetValue(Form, ticks))
-    End Sub
+    Public Property ClockCount As Integer
+        Get
+            Return CInt(ClockCountField.GetValue(Form))
+        End Get
+        Set(ByVal ticks As Integer)
+            OnWindow(Sub() ClockCountField.SetValue(Form, ticks))
+        End Set
+    End Property
+
+    Private Shared ReadOnly ClockCountField As FieldInfo = GetType(MainForm).GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Single(Function(f) f.Name.EndsWith("$intTick") AndAlso f.FieldType Is GetType(Integer))
 
     ''' <summary>
     ''' Runs action on the window's thread, as the window's own events do.

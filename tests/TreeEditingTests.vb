@@ -42,11 +42,11 @@ Public Class TreeEditingTests
 
     ''' <summary>
     ''' Opens the menu of the node named name and presses item (its handler takes onEvent), answering
-    ''' the dialogs that follow.
+    ''' the dialogs that follow. The press's position is the item's, not the tree's: here on no row of the tree.
     ''' </summary>
     Private Sub Choose(ByVal name As String, ByVal item As ToolStripItem, ByVal onEvent As String, ParamArray answers() As Object)
         RightClick(name)
-        Dim args As EventArgs = If(onEvent = "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0), EventArgs.Empty)
+        Dim args As EventArgs = If(onEvent = "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 10000, 0), EventArgs.Empty)
         Dim press As MethodInfo = GetType(ToolStripItem).GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {args.GetType()}, Nothing)
         program.OnWindowAnswering(Sub() press.Invoke(item, {args}), answers)
     End Sub
@@ -195,14 +195,20 @@ Public Class TreeEditingTests
         AddDivision(root, "Row")
         AddPlayer("Row", "First")
         AddPlayer("Row", "Second")
-        Dim order As Func(Of String) = Function() String.Join(",", Node("Row").Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text)) & "|" &
-                                           String.Join(",", Saved(root & ".Row").SelectNodes("subdivisions/subdivision/name").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+        Dim order As Func(Of String, String, String(), String) = Function(parent, id, names) String.Join(",", Node(parent).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).Where(Function(n) names.Contains(n))) & "|" &
+                                           String.Join(",", Saved(id).SelectNodes("subdivisions/subdivision/name").Cast(Of XmlNode)().Select(Function(n) n.InnerText).Where(Function(n) names.Contains(n)))
 
         Choose("Second", program.Form.MoveUpToolStripMenuItem, "OnMouseDown")
-        Assert.Equal("Second,First|Second,First", order())
+        Assert.Equal("Second,First|Second,First", order("Row", root & ".Row", {"First", "Second"}))
 
         Choose("Second", program.Form.MoveDownToolStripMenuItem, "OnMouseDown")
-        Assert.Equal("First,Second|First,Second", order())
+        Assert.Equal("First,Second|First,Second", order("Row", root & ".Row", {"First", "Second"}))
+
+        ' The last node under the root moves up too.
+        AddPlayer(root, "Left")
+        AddPlayer(root, "Right")
+        Choose("Right", program.Form.MoveUpToolStripMenuItem, "OnMouseDown")
+        Assert.Equal("Right,Left|Right,Left", order(root, root, {"Left", "Right"}))
     End Sub
 
     <Fact>

@@ -14,7 +14,6 @@ Public Class UserAndMailTests
     Public Sub New(ByVal program As RunningProgram)
         Me.program = program
         form = program.Form
-        Directory.CreateDirectory(FolderWebData)
     End Sub
 
     Private Shared ReadOnly Property Users As IniFile
@@ -185,7 +184,7 @@ Public Class UserAndMailTests
                              End Sub)
             program.Raise(form.updnEmail, "OnLeave")
             ' The clock sweeps every 1000 ticks per overdue minute; its count is set to that.
-            program.SetClockCount(30000)
+            program.ClockCount = 30000
 
             Dim notice As String = mail.Messages(1).Single()
             Assert.Contains("Subject: Player Response Overdue" & vbLf, notice)
