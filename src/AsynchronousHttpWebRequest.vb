@@ -120,6 +120,9 @@ Class AsynchronousHttpWebRequest
 
                 Dim aw As New AsynchronousHttpWebRequest(Me.HostName, Me.Username, Me.Password)
 
+                ' The event is shared by every request, so it is cleared for this one.
+                allDone.Reset()
+
                 ' Call Class as a parameter to RespCallBack
                 Dim result As IAsyncResult = CType(request.BeginGetResponse(New AsyncCallback(AddressOf RespCallback), myRequestState), IAsyncResult)
 
@@ -128,8 +131,8 @@ Class AsynchronousHttpWebRequest
                 ' Holds the Main thread until event is signaled by the callback.
                 allDone.WaitOne()
 
-                ' Release the HttpWebResponse resource.
-                myRequestState.response.Close()
+                ' Release the HttpWebResponse resource; a failed or aborted request has none.
+                If myRequestState.response IsNot Nothing Then myRequestState.response.Close()
 
             Catch e As WebException
                 Console.WriteLine(vbLf + "Main Exception raised!")
@@ -198,6 +201,9 @@ Class AsynchronousHttpWebRequest
             Console.WriteLine(vbLf + "ReadCallBack Exception raised!")
             Console.WriteLine(vbLf + "Message:{0}", e.Message)
             Console.WriteLine(vbLf + "Status:{0}", e.Status)
+        Catch e As IOException
+            Console.WriteLine(vbLf + "ReadCallBack Exception raised!")
+            Console.WriteLine(vbLf + "Message:{0}", e.Message)
         End Try
         allDone.Set()
     End Sub    ' ReadCallBack

@@ -62,10 +62,10 @@ Public Class GetServerTimeMessage
                 If xmlReader.LocalName = "username" AndAlso xmlReader.NamespaceURI = "http://www.vendor.example" Then
                     Username = xmlReader.ReadElementContentAsString
                 End If
-                If xmlReader.LocalName = "hash" AndAlso xmlReader.NamespaceURI = "http://www.vendor.example" Then
+                If xmlReader.MoveToContent = XmlNodeType.Element AndAlso xmlReader.LocalName = "hash" AndAlso xmlReader.NamespaceURI = "http://www.vendor.example" Then
                     Hash = xmlReader.ReadElementContentAsString
                 End If
-                If xmlReader.LocalName = "time" AndAlso xmlReader.NamespaceURI = "http://www.vendor.example" Then
+                If xmlReader.MoveToContent = XmlNodeType.Element AndAlso xmlReader.LocalName = "time" AndAlso xmlReader.NamespaceURI = "http://www.vendor.example" Then
                     Time = xmlReader.ReadElementContentAsString
                 End If
             End If

@@ -112,12 +112,12 @@ Class HttpRequestTask
                 End While
             End Using
         End If
-        If strPassword = String.Empty Then
-            strPassword = "DEFAULT_PASSWORD_PLACEHOLDER"
-        End If
+        ' A user who is not in the login file, or has no password there, is not verified.
+        If strPassword = String.Empty Then Return False
         TextToDecrypt = strPassword
         decrypt()
         strPassword = decrypted
+        If strPassword Is Nothing Then Return False
         strMd5 = strMD5_Encrypt(strRandom)
         strSha256Hash = strSHA256_Encrypt(strMD5_Encrypt(strPassword) & strMd5)
         If strSha256Hash.ToLower = strHash Then

@@ -176,6 +176,7 @@ Partial Public Class MainForm
         blnHas = False
         ' Only key=value lines after a line reading [EVENTS] are listed, using the key as the
         ' item. Once switched on, listing stays on, so lines in later sections are listed too.
+        If Trim(strLine) = "[EVENTS]" Then blnHas = True
         Do Until strLine Is Nothing
             If InStr(strLine, "=") > 0 Then
                 If blnHas = True Then
@@ -291,7 +292,7 @@ Partial Public Class MainForm
             'Create Listview items
             subItems(0) = intMediaCountNo
             subItems(1) = theFileInfo.Name
-            subItems(2) = Format(theFileInfo.Length, "#,##0") & " KB"
+            subItems(2) = Format(theFileInfo.Length / 1024, "#,##0") & " KB"
             subItems(3) = theFileInfo.LastWriteTime
 
             fileItem = New ListViewItem(subItems)
@@ -673,8 +674,8 @@ Partial Public Class MainForm
             ''format the received text, and append it to the textbox 
             .Font = New System.Drawing.Font("Garamond", 12, System.Drawing.FontStyle.Bold)
             .SelectionColor = System.Drawing.Color.Red
-            ' ReadExisting takes everything buffered so far.
-            .AppendText(SerialPort1.ReadExisting())
+            ' ReadExisting takes everything buffered so far, while the port is still open.
+            If SerialPort1.IsOpen Then .AppendText(SerialPort1.ReadExisting())
             .ScrollToCaret()
 
         End With
@@ -684,96 +685,99 @@ Partial Public Class MainForm
     Private Delegate Sub myDelegate()
 
     Private Sub SerialPort1_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
-        ''invoking the updateTextBox delegate
-        Me.txtDataRecieved.Invoke(New myDelegate(AddressOf updateTextBox))
+        ''invoking the updateTextBox delegate without waiting, as the window may itself be waiting
+        ''for this thread while it closes the port
+        Me.txtDataRecieved.BeginInvoke(New myDelegate(AddressOf updateTextBox))
     End Sub
 
     Private Sub SerialTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SerialTimer.Tick
         Static intCounter As Integer = 0
         ' The timer is off while a tick runs because ShowProgressMessage calls
         ' Application.DoEvents, which could otherwise start another tick inside this one. It is
-        ' switched back on only at the end, so an exception that escapes before then leaves
-        ' polling stopped.
+        ' switched back on at the end, also when an exception escapes the tick.
         SerialTimer.Enabled = False
-        ' "@queue off;" is tested first, so a buffer holding both markers is cleared without
-        ' sending anything.
-        If InStr(txtDataRecieved.Text, "@queue off;") > 0 Then
-            ' Stop EAS message recieved clear and reset
-            txtDataRecieved.Clear()
-            intCounter = 0
-        ElseIf InStr(txtDataRecieved.Text, "@queue on;") > 0 Then
-            'Start streaming serial port data cycle
-            Dim strEASSerData As String = ""
-            ' The whole trimmed buffer, marker text included, is handed on. The box is cleared
-            ' before sending so data arriving during the send starts a new buffer.
-            strEASSerData = txtDataRecieved.Text.Trim
-            txtDataRecieved.Clear()
-            SerialEASSend(strEASSerData)
-            ShowProgressMessage("Completed sending EAS serial data to all divisions.")
-            SaveLog("Completed sending EAS serial data to all divisions.", strEditorLog)
-            intCounter = 0
-        ElseIf File.Exists(FolderSettings & "\EASData.txt") Then
-            'Start ISDN Serial data conversion
-            Dim strFileDst As String
-            Dim strFileSrc As String
-            strFileSrc = FolderSettings & "\EASData.txt"
-            strFileDst = FolderEvents & "\EASData.txt"
-            ' File.Copy without the overwrite flag raises if the destination exists, hence the
-            ' delete.
-            If File.Exists(strFileDst) Then
-                'File already exists and must be deleted before copy
-                File.Delete(strFileDst)
+        Try
+            ' "@queue off;" is tested first, so a buffer holding both markers is cleared without
+            ' sending anything.
+            If InStr(txtDataRecieved.Text, "@queue off;") > 0 Then
+                ' Stop EAS message recieved clear and reset
+                txtDataRecieved.Clear()
+                intCounter = 0
+            ElseIf InStr(txtDataRecieved.Text, "@queue on;") > 0 Then
+                'Start streaming serial port data cycle
+                Dim strEASSerData As String = ""
+                ' The whole trimmed buffer, marker text included, is handed on. The box is cleared
+                ' before sending so data arriving during the send starts a new buffer.
+                strEASSerData = txtDataRecieved.Text.Trim
+                txtDataRecieved.Clear()
+                SerialEASSend(strEASSerData)
+                ShowProgressMessage("Completed sending EAS serial data to all divisions.")
+                SaveLog("Completed sending EAS serial data to all divisions.", strEditorLog)
+                intCounter = 0
+            ElseIf File.Exists(FolderSettings & "\EASData.txt") Then
+                'Start ISDN Serial data conversion
+                Dim strFileDst As String
+                Dim strFileSrc As String
+                strFileSrc = FolderSettings & "\EASData.txt"
+                strFileDst = FolderEvents & "\EASData.txt"
+                ' File.Copy without the overwrite flag raises if the destination exists, hence the
+                ' delete.
+                If File.Exists(strFileDst) Then
+                    'File already exists and must be deleted before copy
+                    File.Delete(strFileDst)
+                End If
+                'This will stream the EAS file to all the divisions
+                File.Copy(strFileSrc, strFileDst)
+                Dim rootnode As TreeNode
+                For Each rootnode In treeViewNetworkStructure.Nodes
+                    ' Only top-level nodes are passed here.
+                    GetNodeIPAndSend(rootnode)
+                Next
+                ' The source is deleted only after the copy and the sends, so the next tick does not
+                ' send it again.
+                File.Delete(FolderSettings & "\EASData.txt")
             End If
-            'This will stream the EAS file to all the divisions
-            File.Copy(strFileSrc, strFileDst)
-            Dim rootnode As TreeNode
-            For Each rootnode In treeViewNetworkStructure.Nodes
-                ' Only top-level nodes are passed here.
-                GetNodeIPAndSend(rootnode)
-            Next
-            ' The source is deleted only after the copy and the sends, so the next tick does not
-            ' send it again.
-            File.Delete(FolderSettings & "\EASData.txt")
-        End If
-        If File.Exists(FolderSettings & "\EASStop.txt") Then
-            ' Stop EAS message recieved clear and reset
-            Dim strFileDst As String
-            Dim strFileSrc As String
-            strFileSrc = FolderSettings & "\EASStop.txt"
-            strFileDst = FolderEvents & "\EASStop.txt"
-            If File.Exists(strFileDst) Then
-                'File already exists and must be deleted before copy
-                File.Delete(strFileDst)
+            If File.Exists(FolderSettings & "\EASStop.txt") Then
+                ' Stop EAS message recieved clear and reset
+                Dim strFileDst As String
+                Dim strFileSrc As String
+                strFileSrc = FolderSettings & "\EASStop.txt"
+                strFileDst = FolderEvents & "\EASStop.txt"
+                If File.Exists(strFileDst) Then
+                    'File already exists and must be deleted before copy
+                    File.Delete(strFileDst)
+                End If
+                'This will stream the EAS file to all the divisions
+                File.Copy(strFileSrc, strFileDst)
+                Dim rootnode As TreeNode
+                For Each rootnode In treeViewNetworkStructure.Nodes
+                    GetNodeIPAndStop(rootnode)
+                Next
+                File.Delete(FolderSettings & "\EASStop.txt")
+                ' EASStop and Email follow the player notifications.
+                EASStop()
+                Email()
             End If
-            'This will stream the EAS file to all the divisions
-            File.Copy(strFileSrc, strFileDst)
-            Dim rootnode As TreeNode
-            For Each rootnode In treeViewNetworkStructure.Nodes
-                GetNodeIPAndStop(rootnode)
-            Next
-            File.Delete(FolderSettings & "\EASStop.txt")
-            ' EASStop and Email follow the player notifications.
-            EASStop()
-            Email()
-        End If
-        'Start EAS file data (from MIS System Format)
-        'Here we copy EAS data into the Events.
-        If File.Exists(FolderSettings & "\data.txt") Then
-            Dim strFileDst As String
-            Dim strFileSrc As String
-            strFileSrc = FolderSettings & "\data.txt"
-            strFileDst = FolderEvents & "\data.txt"
-            If File.Exists(strFileDst) Then
-                'File already exists and must be deleted before copy
-                File.Delete(strFileDst)
+            'Start EAS file data (from MIS System Format)
+            'Here we copy EAS data into the Events.
+            If File.Exists(FolderSettings & "\data.txt") Then
+                Dim strFileDst As String
+                Dim strFileSrc As String
+                strFileSrc = FolderSettings & "\data.txt"
+                strFileDst = FolderEvents & "\data.txt"
+                If File.Exists(strFileDst) Then
+                    'File already exists and must be deleted before copy
+                    File.Delete(strFileDst)
+                End If
+                'This will stream the EAS file to all the divisions
+                File.Copy(strFileSrc, strFileDst)
+                EASFile()
+                Email()
+                ' The copy in FolderEvents is kept and replaced the next time data.txt appears.
+                File.Delete(FolderSettings & "\data.txt")
             End If
-            'This will stream the EAS file to all the divisions
-            File.Copy(strFileSrc, strFileDst)
-            EASFile()
-            Email()
-            ' The copy in FolderEvents is kept and replaced the next time data.txt appears.
-            File.Delete(FolderSettings & "\data.txt")
-        End If
-        SerialTimer.Enabled = True
+        Finally
+            SerialTimer.Enabled = True
+        End Try
     End Sub
 End Class

@@ -85,10 +85,10 @@ Partial Public Class MainForm
 
 #Region "Tick every 20 seconds"
          If mainServerProcess.mNetworkStructure.RootDivision.ResponseOverdueTime <> "" Then
-            ' The value is in seconds and becomes a tick count, e.g. "30" gives 30000. A
-            ' non-numeric value makes CInt throw, and the outer Catch logs it and skips the rest
+            ' The value is in minutes and becomes a count of one-second ticks, e.g. "30" gives 1800.
+            ' A non-numeric value makes CInt throw, and the outer Catch logs it and skips the rest
             ' of this tick.
-            intErrorPeriod = CInt(mainServerProcess.mNetworkStructure.RootDivision.ResponseOverdueTime) * 1000
+            intErrorPeriod = CInt(mainServerProcess.mNetworkStructure.RootDivision.ResponseOverdueTime) * 60
          End If
 
 #Region "Check Selected Player Status every min (Preview image)"
@@ -160,13 +160,13 @@ Partial Public Class MainForm
 
 #End Region
          If mainServerProcess.mNetworkStructure.RootDivision.ResponseOverdueTime <> "" And intErrorPeriod = 0 Then
-            intErrorPeriod = CInt(mainServerProcess.mNetworkStructure.RootDivision.ResponseOverdueTime) * 1000
+            intErrorPeriod = CInt(mainServerProcess.mNetworkStructure.RootDivision.ResponseOverdueTime) * 60
          End If
 #Region "Tick every fixed seconds - intErrorPeriod"
 
          ' The intTick > 0 test is needed because 0 Mod anything is 0, which would sweep on the
-         ' very first tick.
-         If (intTick > 0) And (intTick Mod intErrorPeriod = 0) Then
+         ' very first tick. An overdue time of 0 gives no period, and no sweep.
+         If (intTick > 0) AndAlso (intErrorPeriod > 0) AndAlso (intTick Mod intErrorPeriod = 0) Then
             For Each tnode As TreeNode In treeViewNetworkStructure.Nodes
                subGetNodeStatus(tnode)
             Next
@@ -206,13 +206,11 @@ Partial Public Class MainForm
                   CurrentFolder = FolderEIZPlayer & "\" & selPlayer.Name & "\" & selPlayer.MachineID & ".INI"
                   If File.Exists(CurrentFolder) Then
                      Dim datFileModifiedTime As DateTime = File.GetLastWriteTime(CurrentFolder)
-                     ' Today is midnight, so TotalMinutes is the minutes since midnight of the
-                     ' last write. A negative value means the file was not written today. For
-                     ' example, written at 00:45 with UploadFrequency "60" gives 45 < 60, so the
-                     ' sets are merged. A non-numeric frequency makes CDbl throw into the outer
-                     ' Catch.
-                     Dim dtNow As DateTime = DateTime.Today()
-                     Dim time As TimeSpan = datFileModifiedTime.Subtract(dtNow)
+                     ' TotalMinutes is the minutes since the last write. For example, written 45
+                     ' minutes ago with UploadFrequency "60" gives 45 < 60, so the sets are
+                     ' merged. A non-numeric frequency makes CDbl throw into the outer Catch.
+                     Dim dtNow As DateTime = DateTime.Now()
+                     Dim time As TimeSpan = dtNow.Subtract(datFileModifiedTime)
                      If time.TotalMinutes >= 0 And selPlayer.UploadFrequency.Length > 0 Then
                         If time.TotalMinutes < CDbl(selPlayer.UploadFrequency) Then
                            subMergeSets(selPlayer.Name, selPlayer.Playlists.CurrentPlaylist)
@@ -424,10 +422,9 @@ Partial Public Class MainForm
 
 
       For Index = LBound(EASdata) To UBound(EASdata)
-         ' A segment that contains "@end" but is not exactly "@end". When this matches, the
-         ' message needs at least 12 segments.
+         ' A segment that contains "@end" but is not exactly "@end" holds the message's text.
          If EASdata(Index) <> "" And EASdata(Index) <> "@end" And InStr(EASdata(Index), "@end") > 0 Then
-            Temp = EASdata(11).ToString.Trim
+            Temp = EASdata(Index).ToString.Trim
          End If
       Next
 
@@ -485,7 +482,7 @@ Partial Public Class MainForm
             EASdata = Split(Trim(myString), ";")
             For Index = LBound(EASdata) To UBound(EASdata)
                If EASdata(Index) <> "" And EASdata(Index) <> "@end" And InStr(EASdata(Index), "@end") > 0 Then
-                  Temp = EASdata(11).ToString.Trim
+                  Temp = EASdata(Index).ToString.Trim
                End If
             Next
 
@@ -504,8 +501,8 @@ Partial Public Class MainForm
             txtSubject.Text = Trim(Temp_Subject)
 
 
-            streamIn.Close()
          End If
+         streamIn.Close()
       End If
    End Sub
 

@@ -88,7 +88,12 @@ Partial Public Class MainForm
             writer.WriteString(ModVariables.strUsername)
             writer.WriteEndElement()
             writer.WriteStartElement("Password")
-            writer.WriteString(ModVariables.strPassword)
+            ' The password is kept encrypted with the key that encrypts the users' passwords.
+            If ModVariables.strPassword <> "" Then
+                TextToEncrypt = ModVariables.strPassword
+                encrypt()
+                writer.WriteString(encrypted)
+            End If
             writer.WriteEndElement()
             writer.WriteStartElement("SSL")
             writer.WriteString(ModVariables.blnSSL.ToString)
@@ -235,7 +240,10 @@ Partial Public Class MainForm
                 ModVariables.strUsername = strUsername
             End If
             If strPassword <> "" Then
-                ModVariables.strPassword = strPassword
+                TextToDecrypt = strPassword
+                decrypt()
+                ' A password that does not decrypt was saved as it is, before it was encrypted.
+                ModVariables.strPassword = If(decrypted, strPassword)
             End If
             If strSSL <> "" Then
                 ModVariables.blnSSL = Convert.ToBoolean(strSSL)

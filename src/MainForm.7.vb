@@ -24,10 +24,11 @@ Partial Public Class MainForm
             Dim playerInfo As New MachineInformation
             playerInfo = propPlayer.SelectedObject
             selNode = mainServerProcess.GetNodeInfoFromName(mainServerProcess.mMainForm.treeViewNetworkStructure, playerInfo.Name)
+            Dim strOldSchedule As String = mainServerProcess.GetMachineInfo(selNode).Schedule
 
-            ' Edits are copied to the tree node only when the node found by name has the same ID.
-            ' After the ID itself is edited, the IDs differ and the node keeps its old values.
-            If selNode.MachineID = playerInfo.ID Then
+            ' Edits are copied to the tree node only when the node found by name has the same ID,
+            ' or, when the ID itself is edited, is the selected node whose machine the grid shows.
+            If selNode.MachineID = playerInfo.ID OrElse (e.ChangedItem.Label = "ID" AndAlso selNode Is treeViewNetworkStructure.SelectedNode.Tag) Then
                 selNode.UpdateReady = playerInfo.UpdateReady
                 selNode.UpdateTime = playerInfo.UpdateTime
                 Dim SubSchedFile As New SubdivisionScheduleFile
@@ -87,7 +88,8 @@ Partial Public Class MainForm
                     SubSchedule = selNode.Schedule
                     Dim SubSchedFile As New SubdivisionScheduleFile
                     SubSchedFile = SubSchedule
-                    If SubSchedFile.FileName <> playerInfo.Schedule Then
+                    ' The node already holds the new schedule: the one before the edit is compared.
+                    If strOldSchedule <> playerInfo.Schedule Then
                         playerInfo.UpdateReady = 1
                     End If
                 End If
@@ -495,9 +497,9 @@ Partial Public Class MainForm
                             ' the Catch below logs it and skips the remaining sets.
                             filecontent = filecontent.Remove(0, InStr(filecontent, "Layer=") - 1) 'starts reading from "Layer="
                             If filecontent.Substring(0, 6) = strCheckForLayer Then
-                                ' Only one character is kept as the layer number, so "Layer=7"
-                                ' gives "7" and "Layer=12" gives "1".
-                                strLayerNum = filecontent.Substring(6, 1)
+                                ' The layer number is every digit after "Layer=", so "Layer=7"
+                                ' gives "7" and "Layer=12" gives "12".
+                                strLayerNum = System.Text.RegularExpressions.Regex.Match(filecontent, "^Layer=(\d+)").Groups(1).Value
                             Else
                                 strLayerNum = filecontent.Substring(InStr(filecontent, "Layer="), 1)
                             End If
@@ -509,12 +511,12 @@ Partial Public Class MainForm
                             strContent += filecontent
                         End Using
 
+                        ReadFlag = False ' each chosen file is read from its own "On=" line
                         Using objSetSecondHalf As New StreamReader(strSetCheck)
                             Dim line As [String] = objSetSecondHalf.ReadLine
                             ' ReadFlag turns on at the first "On=" line and stays on for the rest
-                            ' of this file and for later chosen files until it is reset after the
-                            ' loop. Their "[" and "Layer=" lines are skipped, but every other line
-                            ' is kept.
+                            ' of this file. Its "[" and "Layer=" lines are skipped, but every other
+                            ' line is kept.
                             While (line IsNot Nothing)
                                 If (line.StartsWith("[") Or line.StartsWith("Layer=")) Then 'if line starts with [ or Layer= dont add
                                 ElseIf (line.StartsWith("On=")) Then
@@ -575,11 +577,12 @@ Partial Public Class MainForm
             Next
         Catch ex As Exception
             SaveLog(ex.Message & " in subMergeSets")
+            Exit Sub
         End Try
 
 
-        ' Runs after the Try, so the playlist is recorded and the player flagged for update even
-        ' when the merge stopped on an error.
+        ' Runs after the Try, so the playlist is recorded and the player flagged for update only
+        ' when the merge ended without an error.
         subSetCurrentPlaylist(divdiv, strPlaylist)
         divdiv.UpdateReady = 1
         Dim mInfo As MachineInformation = mainServerProcess.GetMachineInfoByID(divdiv.MachineID)

@@ -108,7 +108,7 @@ Partial Public Class MainForm
 
     Private Sub lstUsers_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstUsers.Click
         'If listbox is selected
-        If lstUsers.SelectedIndex > 0 Then
+        If lstUsers.SelectedIndex >= 0 Then
             cmdUserProperties.Enabled = True
             cmdDeleteUser.Enabled = True
         End If
@@ -578,11 +578,11 @@ Partial Public Class MainForm
             ' https://stackoverflow.com/questions/280154/how-to-best-programmatically-change-the-height-of-the-description-in-the-propert
             ' get reference to grids internal controls property
             Dim controlsProperty As Reflection.PropertyInfo
-            controlsProperty = propPlayer.GetType().GetProperty("Controls")
+            controlsProperty = objGrid.GetType().GetProperty("Controls")
 
             ' get the control collection via the controlsProperty
             Dim gridControls As Control.ControlCollection
-            gridControls = controlsProperty.GetValue(propPlayer, Nothing)
+            gridControls = controlsProperty.GetValue(objGrid, Nothing)
 
             ' loop through these to find the control(s) we want to change
             For Each ctl As Control In gridControls
@@ -801,13 +801,17 @@ Partial Public Class MainForm
     ''' in cllAlertPlayerStatus.
     ''' </summary>
     Public Sub subPushFileToPlayers(ByVal objNode As TreeNode, ByVal cllPlayers As List(Of String), ByVal strStatus As String, ByVal strAlert As String)
-        File.WriteAllText(MXInstantCrawlRTF, "{\rtf1\ansi " & Replace(Replace(Replace(strAlert, "\", "\\"), "{", "\{"), "}", "\}") & "\par}")
-        subSaveMXInstantCrawlInfo()
-        subSaveMXInstantCrawlTxt(strStatus)
-        subPushAlertToPlayers(objNode, cllPlayers)
-        For Each strPlayer As String In cllPlayers
-            If Not cllAlertPlayerStatus.ContainsKey(strPlayer) Then cllAlertPlayerStatus(strPlayer) = "Failure"
-        Next
+        Try
+            File.WriteAllText(MXInstantCrawlRTF, "{\rtf1\ansi " & Replace(Replace(Replace(strAlert, "\", "\\"), "{", "\{"), "}", "\}") & "\par}")
+            subSaveMXInstantCrawlInfo()
+            subSaveMXInstantCrawlTxt(strStatus)
+            subPushAlertToPlayers(objNode, cllPlayers)
+        Finally
+            ' Every listed player gets a status, even when the push fails: HandleMessage waits for it.
+            For Each strPlayer As String In cllPlayers
+                If Not cllAlertPlayerStatus.ContainsKey(strPlayer) Then cllAlertPlayerStatus(strPlayer) = "Failure"
+            Next
+        End Try
     End Sub
 
     Private Sub subPushAlertToPlayers(ByVal objNode As TreeNode, ByVal cllPlayers As List(Of String))

@@ -38,10 +38,14 @@ Public Class GetUpdatePlayerMessage
            xmlWriter.WriteStartElement("GARVATRO", "update_player_schedules", "http://www.dalrenor.com")
            xmlWriter.WriteStartElement("GARVATRO", "username", "http://www.dalrenor.com")
            xmlWriter.WriteString(Username)
+           xmlWriter.WriteEndElement()
            xmlWriter.WriteStartElement("GARVATRO", "hash", "http://www.dalrenor.com")
            xmlWriter.WriteString(Hash)
-
            xmlWriter.WriteEndElement()
+           For Each strPlayer As String In UpdatePlayer.UpdatePlayerList
+               xmlWriter.WriteElementString("player", strPlayer)
+           Next
+
            xmlWriter.WriteEndElement()
            Return True
        End Function
@@ -61,7 +65,7 @@ Public Class GetUpdatePlayerMessage
                        Me.Username = xmlReader.ReadElementContentAsString()
                    End If
 
-                   If (xmlReader.LocalName = "hash" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
+                   If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "hash" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
                        Me.Hash = xmlReader.ReadElementContentAsString()
                    End If
 
@@ -154,6 +158,9 @@ Public Class GetUpdatePlayerMessage
 
                            UpdatePlayerList.Add(Value)
 
+                       Else
+                           ' Any other element is skipped with its subtree.
+                           xmlReader.ReadOuterXml()
                        End If
 
                    ElseIf (xmlReader.NodeType = XmlNodeType.Text) Then
@@ -244,14 +251,19 @@ Public Class GetUpdatePlayerMessage
 		xmlWriter.WriteStartElement("GARVATRO", "send_player_alerts", "http://www.dalrenor.com")
 		xmlWriter.WriteStartElement("GARVATRO", "username", "http://www.dalrenor.com")
 		xmlWriter.WriteString(Username)
+           xmlWriter.WriteEndElement()
            xmlWriter.WriteStartElement("GARVATRO", "status", "http://www.dalrenor.com")
            xmlWriter.WriteString(Status)
-
-           xmlWriter.WriteStartElement("GARVATRO", "alert", "http://www.dalrenor.com")
-           xmlWriter.WriteString(Alert)
+           xmlWriter.WriteEndElement()
            xmlWriter.WriteStartElement("GARVATRO", "dwell", "http://www.dalrenor.com")
            xmlWriter.WriteString(Dwell)
            xmlWriter.WriteEndElement()
+           xmlWriter.WriteStartElement("GARVATRO", "alert", "http://www.dalrenor.com")
+           xmlWriter.WriteString(Alert)
+           xmlWriter.WriteEndElement()
+           For Each strPlayer As String In AlertPlayer.PlayerAlertList
+               xmlWriter.WriteElementString("GARVATRO", "player", "http://www.dalrenor.com", strPlayer)
+           Next
            xmlWriter.WriteEndElement()
            Return True
        End Function
@@ -266,10 +278,10 @@ Public Class GetUpdatePlayerMessage
                    If (xmlReader.LocalName = "username" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
                        Me.Username = xmlReader.ReadElementContentAsString()
                    End If
-                   If (xmlReader.LocalName = "status" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
+                   If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "status" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
                        Me.Status = xmlReader.ReadElementContentAsString()
                    End If
-                   If (xmlReader.LocalName = "dwell" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
+                   If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "dwell" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
                        Me.Dwell = xmlReader.ReadElementContentAsString()
                    End If
 
@@ -282,7 +294,7 @@ Public Class GetUpdatePlayerMessage
                        Me.Alert = xmlReader.ReadElementContentAsString()
                    End If
 
-                   If (xmlReader.LocalName = "player") Then
+                   If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "player") Then
                        AlertPlayer = New PlayerAlert
                        AlertPlayer.ReadXml(xmlReader)
                        ' These are copied onto the new instance, whose status and alert start as
@@ -492,6 +504,9 @@ End Class
                            ' assigns PlayerAlert.alert afterwards.
                            Dim Value As String = xmlReader.ReadElementContentAsString()
 
+                       Else
+                           ' Any other element is skipped with its subtree.
+                           xmlReader.ReadOuterXml()
                        End If
 
                    ElseIf (xmlReader.NodeType = XmlNodeType.Text) Then
@@ -617,10 +632,14 @@ End Class
            xmlWriter.WriteStartElement("GARVATRO", "send_monitor_control", "http://www.dalrenor.com")
            xmlWriter.WriteStartElement("GARVATRO", "username", "http://www.dalrenor.com")
            xmlWriter.WriteString(Username)
+           xmlWriter.WriteEndElement()
            xmlWriter.WriteStartElement("GARVATRO", "filename", "http://www.dalrenor.com")
            xmlWriter.WriteString(Filename)
-
            xmlWriter.WriteEndElement()
+           For Each strPlayer As String In PlayerList.PlayerAlertList
+               xmlWriter.WriteElementString("player", strPlayer)
+           Next
+
            xmlWriter.WriteEndElement()
            Return True
        End Function
@@ -635,7 +654,7 @@ End Class
                    If (xmlReader.LocalName = "username") Then
                        Me.Username = xmlReader.ReadElementContentAsString()
                    End If
-                   If (xmlReader.LocalName = "filename") Then
+                   If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "filename") Then
                        Me.Filename = xmlReader.ReadElementContentAsString()
                    End If
                    If (xmlReader.LocalName = "" AndAlso xmlReader.NodeType = XmlNodeType.Whitespace) Then

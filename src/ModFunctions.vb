@@ -43,7 +43,7 @@ Module ModFunctions
     Public Sub FTPUploadFolder(ByVal serverIP As String, ByVal localFolderName As String, ByVal destFolderName As String)
         On Error Resume Next
         Dim cFile As String(), uploader As FTPclient
-        uploader = New FTPclient(serverIP, "EIZServer", "FTP_PASSWORD")
+        uploader = New FTPclient(serverIP, FTPUserID, FTPPassword)
         SaveLog("Upload folder: " & destFolderName)
         cFile = Directory.GetFiles(localFolderName)
         ' The remote path is built by plain concatenation, so destFolderName must end with "/".
@@ -54,8 +54,7 @@ Module ModFunctions
         Dim f As String
         For Each f In cFile
             Dim cfinfo As System.IO.FileInfo = New System.IO.FileInfo(f)
-            uploader.Upload(f, destFolderName & cfinfo.Name, 100000)
-            SaveLog("Upload file: " & cfinfo.Name)
+            If uploader.Upload(f, destFolderName & cfinfo.Name, 100000) Then SaveLog("Upload file: " & cfinfo.Name)
         Next
     End Sub
 
@@ -378,7 +377,9 @@ L0:
             SubKeyRef = BaseRegistryKey.OpenSubKey(Key)
 
             If Not SubKeyRef Is Nothing Then
-                KeyVal = SubKeyRef.GetValue(ValueName).ToString
+                ' A value that the key lacks gives Nothing.
+                KeyVal = CStr(SubKeyRef.GetValue(ValueName))
+                SubKeyRef.Close()
             End If
 
         Catch ex As Exception
@@ -468,6 +469,7 @@ L0:
             ' The original is overwritten only after both streams are closed, so a read error
             ' leaves it unchanged.
             fi.CopyTo(strFilename, True)
+            fi.Delete()
 
         Catch ex As Exception
             ModFunctions.SaveLog("An error has occurred in subRemoveEmptyLines " & ex.Message)
@@ -518,6 +520,7 @@ L0:
             ' Copy temp file to original file, overwrite original file.
             Dim fi As New IO.FileInfo(tempFilename)
             fi.CopyTo(strFilename, True)
+            fi.Delete()
 
         Catch ex As Exception
             ModFunctions.SaveLog("An error has occurred in subAddEmptyLines " & ex.Message)
@@ -547,6 +550,8 @@ L0:
         '  draw the image using the ImageAttributes object
         gr.DrawImage(img, New Rectangle(0, 0, img.Width, img.Height), 0, 0, img.Width, img.Height, _
             GraphicsUnit.Pixel, attributes)
+        gr.Dispose()
+        attributes.Dispose()
 
         Return bmp
     End Function
@@ -584,7 +589,10 @@ L0:
         doc.LoadXml(xml)
 
         Dim ChallengeXmlPath As String = "SOAP:Envelope/SOAP:Body/GARVATRO:authenticate_response/GARVATRO:status"
-        Dim ChallengeString As String = doc.SelectSingleNode(ChallengeXmlPath).ToString
+        Dim namespaces As New XmlNamespaceManager(doc.NameTable)
+        namespaces.AddNamespace("SOAP", "http://schemas.xmlsoap.org/soap/envelope/")
+        namespaces.AddNamespace("GARVATRO", "http://www.dalrenor.com")
+        Dim ChallengeString As String = doc.SelectSingleNode(ChallengeXmlPath, namespaces).InnerText
         Return ChallengeString
     End Function
 
@@ -607,13 +615,13 @@ L0:
 
     Public Sub decrypt()
         Dim rsa As New System.Security.Cryptography.RSACryptoServiceProvider(cp)
-        ' Any failure, such as bad Base64 or a different key, leaves decrypted holding its
-        ' previous value.
+        ' Any failure, such as bad Base64 or a different key, leaves decrypted Nothing.
         Try
             encryptedtextbytes = System.Convert.FromBase64String(TextToDecrypt)
             textbytes = rsa.Decrypt(encryptedtextbytes, True)
             decrypted = encoder.GetString(textbytes)
         Catch e As Exception
+            decrypted = Nothing
         End Try
     End Sub
 

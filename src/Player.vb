@@ -271,17 +271,25 @@ Friend Class Player
             End If
         Else
             ' Player did not respond. Try PING.
-            Dim pingSender As New Ping()
-            ' The ping waits at most 1000 ms, so an unreachable player delays this call by
-            ' about one second.
-            Dim pingReply As PingReply = pingSender.Send(mAddress, 1000)
-            If pingReply.Status = IPStatus.Success Then
-                ' Hardware alive but software not running.
-                mStatus = Status.SoftwareNotResponding
-            Else
-                ' Networking problem or hardware not running.
-                mStatus = Status.HardwareNotResponding
-            End If
+            Using pingSender As New Ping()
+                ' The ping waits at most 1000 ms, so an unreachable player delays this call by
+                ' about one second.
+                Dim pingReply As PingReply = Nothing
+                Try
+                    pingReply = pingSender.Send(mAddress, 1000)
+                Catch ex As PingException
+                    ' The name does not resolve: no reply.
+                Catch ex As ArgumentNullException
+                    ' No address yet, as before the network structure is read: no reply.
+                End Try
+                If pingReply IsNot Nothing AndAlso pingReply.Status = IPStatus.Success Then
+                    ' Hardware alive but software not running.
+                    mStatus = Status.SoftwareNotResponding
+                Else
+                    ' Networking problem or hardware not running.
+                    mStatus = Status.HardwareNotResponding
+                End If
+            End Using
         End If
 
         Return mStatus

@@ -935,6 +935,8 @@ Friend Class ServerProcess
     Private Sub AddFutureTask(ByVal newTask As Task)
         On Error Resume Next
 
+        ' Requests arrive on pool threads while the worker's ManageTasks takes from this list.
+        Monitor.Enter(mFutureTasks)
         Dim futureNode As LinkedListNode(Of Task) = mFutureTasks.First
         Do While futureNode IsNot Nothing AndAlso futureNode.Value.Earliest < newTask.Earliest
             futureNode = futureNode.Next
@@ -944,6 +946,7 @@ Friend Class ServerProcess
         Else
             mFutureTasks.AddLast(newTask)
         End If
+        Monitor.Exit(mFutureTasks)
     End Sub
 
     Private Function UpgradeTaskToPending(ByVal futureNode As LinkedListNode(Of Task)) As LinkedListNode(Of Task)
@@ -1054,6 +1057,7 @@ Friend Class ServerProcess
         Loop
 
         ' If the future tasks need to be upgraded - do it
+        Monitor.Enter(mFutureTasks)
         node = mFutureTasks.First
         Do While node IsNot Nothing
             If node.Value.Earliest <= DateTime.Now Then
@@ -1062,6 +1066,7 @@ Friend Class ServerProcess
                 node = node.Next
             End If
         Loop
+        Monitor.Exit(mFutureTasks)
 
         ' If any pending tasks are ongoing
         node = mPendingTasks.First
@@ -1146,11 +1151,12 @@ Friend Class ServerProcess
 
     Private Shared Function IsPathInFolder(ByVal folderPath As String, ByVal filePath As String) As Boolean
         Try
-            Dim baseFull As String = Path.GetFullPath(folderPath)
+            ' A "\" in either path is a separator wherever the program runs.
+            Dim baseFull As String = Path.GetFullPath(folderPath.Replace("\"c, Path.DirectorySeparatorChar))
             If Not baseFull.EndsWith(Path.DirectorySeparatorChar.ToString()) Then
                 baseFull &= Path.DirectorySeparatorChar
             End If
-            Return Path.GetFullPath(filePath).StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
+            Return Path.GetFullPath(filePath.Replace("\"c, Path.DirectorySeparatorChar)).StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception
             Return False
         End Try
@@ -1287,11 +1293,14 @@ Friend Class ServerProcess
                 mMainForm.subPushFileToPlayers(mMainForm.treeViewNetworkStructure.Nodes(0), mAlertPlayers.PlayerAlertList, mAlertPlayers.status, mAlertPlayers.alert)
 
                 Dim getAlertPlayerStatusresponse As New GetPlayerAlertStatusResponseMessage
-                Do Until mAlertPlayers.PlayerAlertList.Count = MainForm.cllAlertPlayerStatus.Count
-                    If mAlertPlayers.PlayerAlertList.Count = MainForm.cllAlertPlayerStatus.Count Then
+                ' Waits, without spinning, until every listed player has a status; a player listed
+                ' twice has one.
+                Do Until mAlertPlayers.PlayerAlertList.TrueForAll(AddressOf MainForm.cllAlertPlayerStatus.ContainsKey)
+                    If mAlertPlayers.PlayerAlertList.TrueForAll(AddressOf MainForm.cllAlertPlayerStatus.ContainsKey) Then
                         HandleMessage = getAlertPlayerStatusresponse
                         Exit Do
                     End If
+                    Thread.Sleep(100)
                 Loop
 
                 HandleMessage = getAlertPlayerStatusresponse
@@ -1358,6 +1367,8 @@ Friend Class ServerProcess
             Dim strFileNamePlus As String
             Dim xmlWebDoc As XmlDocument
             Dim xmlWebNode As XmlNode
+            ' The file named in the message must be one of the web data folder's own.
+            If Not IsPathInFolder(FolderWebData, FolderWebData & strFilename) Then Throw New UnauthorizedAccessException(strFilename & " is not in the web data folder")
             For Each strPlayer In cllPlayers
                 minfo = GetMachineInfoByID(strPlayer)
                 strParent = minfo.Monitor
@@ -1462,6 +1473,7 @@ Friend Class ServerProcess
 
             End Select
         Next
+        libraryReader.Close()
         Return xmlSchedulesNode
     End Function
 
@@ -1529,7 +1541,8 @@ Friend Class ServerProcess
         TextToDecrypt = login.IniReadValue(strUserName, "UserPwd")
         decrypt()
 
-        If decrypted = strPassword Then
+        ' A user with no password that decrypts, such as one not in the file, fails.
+        If decrypted IsNot Nothing AndAlso decrypted = strPassword Then
             strReturn = "Success"
         End If
         Return strReturn
@@ -1637,6 +1650,7 @@ L0:
                         sSchedule = GetGroupSchedule(sGroupName)
                     End If
                     If groupPriority < i Then
+                        i = groupPriority
                         sSchedule = GetGroupSchedule(sGroupName)
                     End If
                 Next
@@ -2863,7 +2877,7 @@ L0:
         'Ability to allow previewing of the movies
         Dim strVariable As String
         Dim strValue As String
-        Dim a() As String
+        Dim a(5) As String
         Dim strFilenamePlaylist As String = FolderWebData & "Playlists.ini"
         If File.Exists(FilePathPlaylists) Then
             Kill(FilePathPlaylists)
@@ -2893,7 +2907,7 @@ L0:
                     End Using
                 End Using
             Else
-                Using fs As New FileStream(FilePathPlaylists, FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
+                Using fs As New FileStream(FilePathPlaylists, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
                     Using objSR As New StreamReader(fs)
                         Dim line As String = objSR.ReadLine()
                         'Loop until EOF

@@ -59,6 +59,7 @@ Public Class frmAddUser
                         Dim strPlayer As String = ""
                         ' This assumes at least one root node. Only checked leaf nodes are
                         ' collected, as comma-joined node text.
+                        strCheckedNodes = String.Empty
                         GetCheckedNodes(Me.tvPlayers.Nodes(0))
                         strPlayer = strCheckedNodes
                         Dim strPage As String = ""
@@ -73,7 +74,7 @@ Public Class frmAddUser
                         If Me.chkPlaylistEditor.Checked = True Then
                             strPage = "playlistsummary.aspx"
                         End If
-                        If Me.chkZone4.Checked = True And strPlayer.Contains("all") = False And strPlayer.Contains(",") = False Then
+                        If Me.chkZone4.Checked = True And strPlayer <> "all" And strPlayer.Contains(",") = False Then
                             strPage = "playlistsummary.aspx"
                         End If
                         ' Encryption runs before any write, so a failure here leaves the file
@@ -117,6 +118,7 @@ Public Class frmAddUser
                 End If
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
     ''' <summary>

@@ -14,8 +14,8 @@ Public Class frmMailServer
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         ' IsNumeric also accepts decimals, so CInt below rounds "25.4" to 25; a number outside the
-        ' Integer range passes here but throws at the conversion.
-        If Not IsNumeric(txtPort.Text) Then
+        ' Integer range is refused as well.
+        If Not IsNumeric(txtPort.Text) OrElse Math.Abs(Val(txtPort.Text)) > Integer.MaxValue Then
             MessageBox.Show("Please enter a number", "Invalid Input", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If

@@ -29,11 +29,11 @@ Public Class frmSelectDivision
 
         tvPlayers.Select()
 
-        ' The caption must hold a four-character prefix and then "To". The name is the text in
-        ' between, trimmed: for "Move Lobby To X", IndexOf("To") is 11, so Substring(4, 7) gives "
-        ' Lobby ", which trims to "Lobby". The first "To" ends the name. Without "To" the length
-        ' is negative and Substring throws.
-        Dim strNodeToBeMoved As String = Me.Text.Substring(4, Me.Text.IndexOf("To") - 4)
+        ' The caption must hold a four-character prefix and then " To ". The name is the text in
+        ' between, trimmed: for "Move Lobby To X", LastIndexOf(" To ") is 10, so Substring(4, 6)
+        ' gives " Lobby", which trims to "Lobby". The last " To " ends the name, so a name such as
+        ' "Tower" keeps its "To". Without " To " the length is negative and Substring throws.
+        Dim strNodeToBeMoved As String = Me.Text.Substring(4, Me.Text.LastIndexOf(" To ") - 4)
         Dim objNodeToBeMoved As System.Windows.Forms.TreeNode
         objNodeToBeMoved = FindNodeByNodeName(Trim(strNodeToBeMoved))
         objNodeToBeMoved.ForeColor = System.Drawing.SystemColors.HotTrack
@@ -146,13 +146,13 @@ Public Class frmSelectDivision
             'Do nothing
 
             Dim strCanvasPlayerID As String
-            strCanvasPlayerID = Me.Text.Substring(4, Me.Text.IndexOf("To") - 4)
+            strCanvasPlayerID = Me.Text.Substring(4, Me.Text.LastIndexOf(" To ") - 4)
             Dim NewSubdivision As NetworkSubdivision
-            NewSubdivision = objServerProcess.GetSubdivisionByID(Trim(strCanvasPlayerID))
+            NewSubdivision = objServerProcess.GetSubdivisionByID(strOriginalParentID & "." & Trim(strCanvasPlayerID))
 
             ' The new ID is the chosen division's path plus the player name: "Root.West" and
             ' "Lobby" give "Root.West.Lobby".
-            Dim strNewPlayerID As String = strMovedNodeID & "." & Trim(Me.Text.Substring(4, Me.Text.IndexOf("To") - 4))
+            Dim strNewPlayerID As String = strMovedNodeID & "." & Trim(Me.Text.Substring(4, Me.Text.LastIndexOf(" To ") - 4))
 
             ' The player is removed from the network structure before it is re-added under its new
             ' ID.

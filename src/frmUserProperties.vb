@@ -91,10 +91,14 @@ Public Class frmUserProperties
                                     If cnt > 0 Then
                                         cnt = cnt + 1
                                         TextToDecrypt = strValue
-                                        ' A failed decrypt throws into the outer Catch, so the
-                                        ' remaining keys for this user are not loaded.
-                                        decrypt()
-                                        txtPassword.Text = decrypted
+                                        ' A password that does not decrypt leaves the box empty, to
+                                        ' be typed again; the user's other keys are still loaded.
+                                        Try
+                                            decrypt()
+                                            txtPassword.Text = decrypted
+                                        Catch ex As CryptographicException
+                                        Catch ex As FormatException
+                                        End Try
                                     End If
                                 Case "PLAYER"
                                     If cnt > 0 Then
@@ -161,6 +165,7 @@ Public Class frmUserProperties
                 End Using
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -204,7 +209,7 @@ Public Class frmUserProperties
             objServerProcess.mMainForm.lstUsers.SelectedIndex = intIndex
             Me.Close()
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -345,11 +350,13 @@ Public Class frmUserProperties
             End If
             strPlayers = ""
 
+            strCheckedNodes = String.Empty
+            intCheckedNodes = 0
             GetCheckedNodes(tvPlayers.Nodes(0))
             GetCheckedNodeCount(tvPlayers.Nodes(0))
             strPlayers = strCheckedNodes
             values = New String() {}
-            values = strPlayers.Split(",".ToCharArray())
+            values = strPlayers.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
             ' When every player is checked, the list is stored as "all" instead of the names.
             If values.Length = objServerProcess.cllPlayers.Count Then
                 strPlayers = "all"
@@ -366,7 +373,7 @@ Public Class frmUserProperties
             End If
             ' Local content control with a single player (no "all" and no comma) also opens the
             ' playlist page.
-            If chkZone4.Checked = True And strPlayers.Contains("all") = False And strPlayers.Contains(",") = False Then strPage = "playlistsummary.aspx"
+            If chkZone4.Checked = True And strPlayers <> "all" And strPlayers.Contains(",") = False Then strPage = "playlistsummary.aspx"
 
 
             Dim config As New IniFile(strFilename)
@@ -405,7 +412,8 @@ Public Class frmUserProperties
             End If
             config.IniWriteValue(strUserName, "UserType", strUserType)
         Catch ex As Exception
-
+            ' The caller keeps the dialog open and shows why.
+            Throw
         End Try
     End Sub
 

@@ -87,8 +87,7 @@ Public Class ClockTests
         Directory.CreateDirectory(FolderPlaylists & "\Evening")
         File.WriteAllText(FolderPlaylists & "\Evening\Evening.set", "[Layer1]" & vbCrLf & "Layer=3" & vbCrLf & "On=True" & vbCrLf & "Dusk.mpg" & vbCrLf & "Stars.mpg" & vbCrLf)
         program.OnWindow(Sub() player.Playlists = New SubdivisionPlaylists With {.Playlists = "Evening", .CurrentPlaylist = "Evening", .Shuffle = True})
-        ' Merged while the player's settings were written today within its upload frequency's minutes
-        ' after midnight: 1440 is the whole day.
+        ' Merged while the player's settings were written within its upload frequency's minutes.
         Dim settings As New IniFile(FolderEIZPlayer & "\Shuffled\" & player.MachineID & ".INI")
         settings.IniWriteValue("Setting", "UploadFrequency", "1440")
 

@@ -168,6 +168,12 @@ Public Class EasTests
                 RunningProgram.WaitFor(Function() form.txtDataRecieved.Text = "")
                 Assert.Equal("", form.txtDataRecieved.Text)
                 Assert.Single(form.ListViewProcess.Items.Cast(Of ListViewItem)(), Function(item) item.SubItems(1).Text = "Completed sending EAS serial data to all divisions.")
+
+                ' A shorter message carries its text in whichever segment holds "@end".
+                Const Flood As String = "@begin,91;FLOOD WARNING FOR TEST COUNTY@end;@queue on;"
+                Receive(pair, Flood)
+                Assert.Contains("FLOOD WARNING FOR TEST COUNTY HAS BEEN SENT AT", mail.Messages(2).Last())
+                Assert.Equal({Flood, "FLOOD WARNING FOR TEST COUNTY"}, Received(unit, "EASData.txt"))
             Finally
                 program.Raise(form.cmdDisconnect, "OnClick")
             End Try

@@ -16,8 +16,8 @@ Public Class FileListTests
         program.Raise(program.Form.ButtonUpdateList, "OnClick")
 
         Dim row As ListViewItem = program.Form.ListViewMedia.Items.Cast(Of ListViewItem)().Single(Function(item) item.SubItems(1).Text = "clip.mpg")
-        Assert.Equal("2,048 KB", row.SubItems(2).Text)
-        Assert.Contains("clip.mpg * 2,048 KB * ", File.ReadAllLines(FolderLists & "\Media.txt").Single(Function(line) line.StartsWith("clip.mpg")))
+        Assert.Equal("2 KB", row.SubItems(2).Text)
+        Assert.Contains("clip.mpg * 2 KB * ", File.ReadAllLines(FolderLists & "\Media.txt").Single(Function(line) line.StartsWith("clip.mpg")))
         Assert.Contains(File.ReadAllLines(FolderLists & "\Settings.txt"), Function(line) line.StartsWith("MXEASSettings.INI * "))
     End Sub
 End Class

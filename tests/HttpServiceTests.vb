@@ -51,19 +51,21 @@ Public Class HttpServiceTests
     ''' <summary>
     ''' A fresh challenge, and the hash of the password with it as a player or dashboard signs.
     ''' </summary>
-    Private Shared Function SignedFields(ByVal password As String) As String
+    Private Shared Function SignedFields(ByVal password As String, Optional ByVal user As String = ServiceFixture.User) As String
         Dim challenge As String = Field(RunningProgram.Post("<GARVATRO:authenticate " & G & "/>"), "status")
         Dim md5 As String = Hex(New MD5CryptoServiceProvider().ComputeHash(Encoding.ASCII.GetBytes(password)))
         Dim hash As String = Hex(New SHA256Managed().ComputeHash(Encoding.ASCII.GetBytes(md5 & challenge)))
-        Return "<GARVATRO:username>" & ServiceFixture.User & "</GARVATRO:username><GARVATRO:hash>" & hash & "</GARVATRO:hash>"
+        Return "<GARVATRO:username>" & user & "</GARVATRO:username><GARVATRO:hash>" & hash & "</GARVATRO:hash>"
     End Function
 
     <Fact>
     Public Sub AuthenticateGivesAFreshChallenge()
-        Dim first As String = Field(RunningProgram.Post("<GARVATRO:authenticate " & G & "/>"), "status")
+        Dim reply As String = RunningProgram.Post("<GARVATRO:authenticate " & G & "/>")
+        Dim first As String = Field(reply, "status")
         Dim second As String = Field(RunningProgram.Post("<GARVATRO:authenticate " & G & "/>"), "status")
         Assert.Matches("^[0-9a-f]{32}$", first)
         Assert.NotEqual(first, second)
+        Assert.Equal(first, ParseChallenge(reply))
     End Sub
 
     <Fact>
@@ -71,6 +73,9 @@ Public Class HttpServiceTests
         Dim reply As String = RunningProgram.Post("<GARVATRO:get_server_status " & G & ">" & SignedFields(ServiceFixture.Password) & "</GARVATRO:get_server_status>")
         Assert.Equal("Main Server is running", Field(reply, "status"))
         reply = RunningProgram.Post("<GARVATRO:get_server_status " & G & ">" & SignedFields("wrong") & "</GARVATRO:get_server_status>")
+        Assert.Equal("Username or Password incorrect", Field(reply, "text"))
+        ' A user who is not in the login file is refused whatever the password.
+        reply = RunningProgram.Post("<GARVATRO:get_server_status " & G & ">" & SignedFields(ServiceFixture.Password, "carl") & "</GARVATRO:get_server_status>")
         Assert.Equal("Username or Password incorrect", Field(reply, "text"))
     End Sub
 
@@ -156,6 +161,9 @@ Public Class HttpServiceTests
         Assert.Equal("Success", login("bob", "Bob9"))
         Assert.Equal("Failure", login(ServiceFixture.User, "Bob9"))
         Assert.Equal("Failure", login("bob", ServiceFixture.Password))
+        ' Nor does a user who is not in the file pass, with the last password checked or with none.
+        Assert.Equal("Failure", login("carl", "Bob9"))
+        Assert.Equal("Failure", login("carl", ""))
     End Sub
 
     <Fact>

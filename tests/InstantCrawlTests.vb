@@ -57,7 +57,8 @@ Public Class InstantCrawlTests
             Directory.CreateDirectory(FolderWebImages)
             Const G As String = "xmlns:GARVATRO=""http://www.dalrenor.com"""
 
-            Assert.Contains("send_player_alerts_response", RunningProgram.Post("<GARVATRO:send_player_alerts " & G & "><GARVATRO:username>ann</GARVATRO:username><GARVATRO:status>@START_INSTANT_CRAWL</GARVATRO:status><GARVATRO:dwell>20</GARVATRO:dwell><GARVATRO:alert>Leave by the {east} door</GARVATRO:alert><GARVATRO:player>AlertReached</GARVATRO:player><GARVATRO:player>AlertLost</GARVATRO:player></GARVATRO:send_player_alerts>"))
+            ' A player listed twice, as in two of the dashboard's groups, has one status.
+            Assert.Contains("send_player_alerts_response", RunningProgram.Post("<GARVATRO:send_player_alerts " & G & "><GARVATRO:username>ann</GARVATRO:username><GARVATRO:status>@START_INSTANT_CRAWL</GARVATRO:status><GARVATRO:dwell>20</GARVATRO:dwell><GARVATRO:alert>Leave by the {east} door</GARVATRO:alert><GARVATRO:player>AlertReached</GARVATRO:player><GARVATRO:player>AlertLost</GARVATRO:player><GARVATRO:player>AlertLost</GARVATRO:player></GARVATRO:send_player_alerts>"))
             Dim answer As String = RunningProgram.Post("<GARVATRO:get_player_alert_status " & G & "/>")
 
             Assert.Contains("<player><name>AlertReached</name><status>Success</status></player>", answer)

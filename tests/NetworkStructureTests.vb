@@ -50,6 +50,11 @@ Public Class NetworkStructureTests
     End Sub
 
     <Fact>
+    Public Sub APlayerWithNoAddressYetDoesNotRespond()
+        Assert.Equal(Player.Status.HardwareNotResponding, New Player().UpdateStatus())
+    End Sub
+
+    <Fact>
     Public Sub ReadingAnotherDocumentGivesFalse()
         Assert.False(New NetworkStructure().ReadXml(XmlReader.Create(New StringReader("<System><Name>X</Name></System>"))))
     End Sub

@@ -98,17 +98,33 @@ Public Class MiscButtonTests
 
     <Fact>
     Public Sub FolderButtonsUploadAndDownloadTheLists()
-        Using ftp As New FtpServer("EIZServer", "FTP_PASSWORD")
-            File.WriteAllText(FolderLists & "\Up.txt", "up")
-            Directory.CreateDirectory(Path.Combine(ftp.Root, "Lists"))
-            File.WriteAllText(Path.Combine(ftp.Root, "Lists", "Down.txt"), "down")
+        ' Both buttons log in with the FTP login of the program's settings.
+        Dim user As String = FTPUserID
+        Dim password As String = FTPPassword
+        FTPUserID = "Lister"
+        FTPPassword = "Lists4"
+        Try
+            Using ftp As New FtpServer("Lister", "Lists4")
+                File.WriteAllText(FolderLists & "\Up.txt", "up")
+                Directory.CreateDirectory(Path.Combine(ftp.Root, "Lists"))
+                File.WriteAllText(Path.Combine(ftp.Root, "Lists", "Down.txt"), "down")
 
-            Click(program.Form.Button4, ftp.Host)
-            Click(program.Form.Button5, ftp.Host)
+                Click(program.Form.Button4, ftp.Host)
+                Click(program.Form.Button5, ftp.Host)
 
-            Assert.Equal("up", File.ReadAllText(Path.Combine(ftp.Root, "bb", "Up.txt")))
-            Assert.Equal("down", File.ReadAllText(FolderLists & "\Down.txt"))
-        End Using
+                Assert.Equal("up", File.ReadAllText(Path.Combine(ftp.Root, "bb", "Up.txt")))
+                Assert.Equal("down", File.ReadAllText(FolderLists & "\Down.txt"))
+            End Using
+        Finally
+            FTPUserID = user
+            FTPPassword = password
+        End Try
+
+        ' A file that does not reach the server is not logged as uploaded.
+        Dim uploaded As Func(Of Integer) = Function() File.ReadAllLines(FilePathLog).Count(Function(line) line.EndsWith("Upload file: Up.txt"))
+        Dim before As Integer = uploaded()
+        Click(program.Form.Button4, "127.0.0.1:1")
+        Assert.Equal(before, uploaded())
     End Sub
 
     <Fact>

@@ -2,7 +2,17 @@ Public Class ProgramStartTests
     <Fact>
     Public Sub StartsAnswersAndLeavesItsFilesWhenClosed()
         Dim settings As String = Path.Combine(RunningProgram.StartupFolder, "Application", "Settings")
-        Dim program As New RunningProgram()
+        ' The EAS event list is read from its settings file, here one whose first line starts the list.
+        Dim events As String = Path.Combine(settings, "MXEASSettings.INI")
+        Dim shipped As String = File.ReadAllText(events)
+        File.WriteAllLines(events, File.ReadAllLines(events).SkipWhile(Function(line) line.StartsWith(";")))
+        Dim program As RunningProgram
+        Try
+            program = New RunningProgram()
+        Finally
+            File.WriteAllText(events, shipped)
+        End Try
+        Assert.Contains("TOR", program.Form.lstEASEvents.Items.Cast(Of String)())
 
         Dim reply As String = RunningProgram.Post("<GARVATRO:authenticate xmlns:GARVATRO=""http://www.dalrenor.com""/>")
         Dim challenge As String = System.Text.RegularExpressions.Regex.Match(reply, "<GARVATRO:status>([0-9a-f]*)</GARVATRO:status>").Groups(1).Value

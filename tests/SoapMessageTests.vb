@@ -1,9 +1,9 @@
 Imports System.Xml
 
 Public Class SoapMessageTests
-    Private Shared Function RoundTrip(ByVal message As Message) As Message
+    Private Shared Function RoundTrip(ByVal message As Message, Optional ByVal indent As Boolean = False) As Message
         Dim text As New StringWriter
-        Using writer As XmlWriter = XmlWriter.Create(text)
+        Using writer As XmlWriter = XmlWriter.Create(text, New XmlWriterSettings With {.Indent = indent})
             Dim envelope As New SoapMessage With {.MessageInfo = message}
             envelope.WriteXml(writer)
         End Using
@@ -40,6 +40,47 @@ Public Class SoapMessageTests
         Assert.Equal({"c.jpg", "9"}, {capture.FileName, capture.Dwell})
         Assert.Equal("du", DirectCast(RoundTrip(New GetServerTimeMessage With {.Username = "du"}), GetServerTimeMessage).Username)
         Assert.IsType(Of GetServerTimeResponseMessage)(RoundTrip(New GetServerTimeResponseMessage))
+    End Sub
+
+    <Fact>
+    Public Sub RequestsWithPlayersComeBackWholeAlsoWhenIndented()
+        For Each indent As Boolean In {False, True}
+            Dim update As New GetUpdatePlayerMessage With {.Username = "ann", .Hash = "h3"}
+            update.UpdatePlayer.UpdatePlayerList.AddRange({"Main Server.Hall", "Main Server.Desk"})
+            update = DirectCast(RoundTrip(update, indent), GetUpdatePlayerMessage)
+            Assert.Equal({"ann", "h3"}, {update.Username, update.Hash})
+            Assert.Equal({"Main Server.Hall", "Main Server.Desk"}, update.UpdatePlayer.UpdatePlayerList)
+
+            Dim alert As New GetPlayerAlertMessage With {.Username = "ann", .Status = "@START_INSTANT_CRAWL", .Dwell = "20", .Alert = "Leave now"}
+            alert.AlertPlayer.PlayerAlertList.AddRange({"Hall", "Desk"})
+            alert = DirectCast(RoundTrip(alert, indent), GetPlayerAlertMessage)
+            Assert.Equal({"ann", "@START_INSTANT_CRAWL", "20", "Leave now"}, {alert.Username, alert.Status, alert.Dwell, alert.Alert})
+            Assert.Equal({"Hall", "Desk"}, alert.AlertPlayer.PlayerAlertList)
+
+            Dim monitor As New GetMonitorControlStatusMessage With {.Username = "ann", .Filename = "Hall.xml"}
+            monitor.PlayerList.PlayerAlertList.Add("Main Server.Hall")
+            monitor = DirectCast(RoundTrip(monitor, indent), GetMonitorControlStatusMessage)
+            Assert.Equal({"ann", "Hall.xml"}, {monitor.Username, monitor.Filename})
+            Assert.Equal({"Main Server.Hall"}, monitor.PlayerList.PlayerAlertList)
+
+            Dim time = DirectCast(RoundTrip(New GetServerTimeMessage With {.Username = "du", .Hash = "h4"}, indent), GetServerTimeMessage)
+            Assert.Equal({"du", "h4"}, {time.Username, time.Hash})
+            Assert.NotEmpty(time.Time)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub AnOtherElementAmongThePlayersIsSkipped()
+        For Each request As String In {"<G:update_player_schedules xmlns:G=""http://www.dalrenor.com""><G:username>ann</G:username><G:hash>h</G:hash><player>Hall</player><note>new</note><player>Desk</player></G:update_player_schedules>",
+                                       "<G:send_player_alerts xmlns:G=""http://www.dalrenor.com""><G:username>ann</G:username><G:player>Hall</G:player><G:note>new</G:note><G:player>Desk</G:player></G:send_player_alerts>"}
+            Dim envelope As String = "<SOAP:Envelope xmlns:SOAP=""http://schemas.xmlsoap.org/soap/envelope/""><SOAP:Body>" & request & "</SOAP:Body></SOAP:Envelope>"
+            Dim read As New SoapMessage
+            ' Run apart, so that a reader that never ends fails the test instead of hanging it.
+            Dim reading As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() read.ReadXml(XmlReader.Create(New StringReader(envelope))))
+            Assert.True(reading.Wait(10000), "the reader did not end")
+            Dim players As List(Of String) = If(TypeOf read.MessageInfo Is GetUpdatePlayerMessage, DirectCast(read.MessageInfo, GetUpdatePlayerMessage).UpdatePlayer.UpdatePlayerList, DirectCast(read.MessageInfo, GetPlayerAlertMessage).AlertPlayer.PlayerAlertList)
+            Assert.Equal({"Hall", "Desk"}, players)
+        Next
     End Sub
 
     <Fact>

@@ -72,6 +72,21 @@ Public Class TreeEditingTests
         Return GetValueFromINIFile(FolderEIZPlayer & "\" & player & "\" & id & ".INI", "Setting", item)
     End Function
 
+    ''' <summary>
+    ''' Types value into the row labelled label of the property grid, as the user does.
+    ''' </summary>
+    Private Sub EditInGrid(ByVal label As String, ByVal value As String)
+        program.OnWindow(Sub()
+                             Dim rootItem As GridItem = CType(GetType(PropertyGrid).GetProperty("RootGridItem", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(program.Form.propPlayer), GridItem)
+                             Dim row As GridItem = Rows(rootItem).Single(Function(item) item.Label = label)
+                             row.GetType().GetMethods(BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Single(Function(m) m.Name = "SetValue").Invoke(row, {value, Nothing})
+                         End Sub)
+    End Sub
+
+    Private Shared Function Rows(ByVal item As GridItem) As IEnumerable(Of GridItem)
+        Return item.GridItems.Cast(Of GridItem)().SelectMany(Function(child) {child}.Concat(Rows(child)))
+    End Function
+
     Private Shared Function Status(ByVal player As String, ByVal item As String) As String
         Return GetValueFromINIFile(FolderWebData & "PlayerStatus.ini", player, item)
     End Function
@@ -215,19 +230,36 @@ Public Class TreeEditingTests
     Public Sub MoveToAnotherDivisionPutsThePlayerThereAndGivesItsSettingTheNewID()
         AddDivision(root, "North")
         AddDivision(root, "South")
-        AddPlayer("North", "Roamer")
-        Dim oldSetting As String = FolderEIZPlayer & "\Roamer\" & root & ".North.Roamer.INI"
+        ' A name holding "To", as the dialog's caption "Move ... To Another Division" does.
+        AddPlayer("North", "Tower")
+        Dim oldSetting As String = FolderEIZPlayer & "\Tower\" & root & ".North.Tower.INI"
 
-        Choose("Roamer", program.Form.MoveToAnotherDivisionToolStripMenuItem, "OnClick", CType(Sub(dialog As Form)
+        Choose("Tower", program.Form.MoveToAnotherDivisionToolStripMenuItem, "OnClick", CType(Sub(dialog As Form)
                                                                                                      Dim choice As frmSelectDivision = CType(dialog, frmSelectDivision)
                                                                                                      choice.tvPlayers.SelectedNode = choice.FindNodeByNodeName("South")
                                                                                                      choice.cmdOK.PerformClick()
                                                                                                  End Sub, Action(Of Form)))
 
-        Assert.Equal("South", Node("Roamer").Parent.Text)
-        Assert.NotNull(Saved(root & ".South.Roamer"))
-        Assert.Null(Saved(root & ".North.Roamer"))
-        Assert.Equal(root & ".South.Roamer", GetValueFromINIFile(oldSetting, "Setting", "NewID"))
+        Assert.Equal("South", Node("Tower").Parent.Text)
+        Assert.NotNull(Saved(root & ".South.Tower"))
+        Assert.Null(Saved(root & ".North.Tower"))
+        Assert.Equal(root & ".South.Tower", GetValueFromINIFile(oldSetting, "Setting", "NewID"))
+    End Sub
+
+    <Fact>
+    Public Sub AScheduleTypedInTheGridFlagsAnUpdateAndATypedIdIsSaved()
+        AddPlayer(root, "Stage")
+        program.OnWindow(Sub() Tree.SelectedNode = program.Form.GetNode("Stage", Tree.Nodes))
+        Assert.NotEqual("1", Setting("Stage", root & ".Stage", "UpdateReady"))
+
+        EditInGrid("Schedule", "Show.sch")
+        Assert.Equal("1", Setting("Stage", root & ".Stage", "UpdateReady"))
+        Assert.Equal("Show.sch", Saved(root & ".Stage")("schedule").InnerText)
+
+        program.OnWindow(Sub() Tree.SelectedNode = program.Form.GetNode("Stage", Tree.Nodes))
+        EditInGrid("ID", root & ".Podium")
+        Assert.NotNull(Saved(root & ".Podium"))
+        Assert.Null(Saved(root & ".Stage"))
     End Sub
 
     <Fact>

@@ -92,13 +92,17 @@ Public Class UserAndMailTests
                                             type("dan", "")
                                         End Sub, Action(Of Form)), Acknowledge,
                                   CType(Sub(dialog As Form) type("cal", "Other2"), Action(Of Form)), Acknowledge,
+                                  CType(Sub(dialog As Form) type("dan", New String("x"c, 200)), Action(Of Form)), Acknowledge,
                                   CType(Sub(dialog As Form)
                                             adding.txtUser.Text = "d@n"
                                             adding.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnLeave", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(adding.txtUser, {EventArgs.Empty})))
                                         End Sub, Action(Of Form)), Acknowledge,
                                   CType(Sub(dialog As Form) adding.Close(), Action(Of Form)))
 
-        Assert.Equal({"You must assign a username and password", "Username is already found", "The textbox cannot contain illegal characters"}, shown)
+        ' A password too long to encrypt is refused with the reason.
+        Assert.Equal(4, shown.Count)
+        Assert.NotEmpty(shown(2))
+        Assert.Equal({"You must assign a username and password", "Username is already found", "The textbox cannot contain illegal characters"}, {shown(0), shown(1), shown(3)})
         Assert.Equal("", adding.txtUser.Text)
         Assert.Equal("", Users.IniReadValue("dan", "UserName"))
         Assert.Equal("Taken1", Decrypted(Users.IniReadValue("cal", "UserPwd")))
@@ -108,16 +112,45 @@ Public Class UserAndMailTests
     Public Sub UserPropertiesShowTheUserAndSaveItBack()
         ListUser("dora", "First3")
         Dim loaded As String = Nothing
+        ' The network has exactly one player, which the user is not given.
+        Dim players As List(Of String) = ServerProcess.GetServerProcess().cllPlayers
+        Dim kept As String() = players.ToArray()
+        program.OnWindow(Sub()
+                             players.Clear()
+                             players.Add("Only")
+                         End Sub)
 
-        program.OnWindowAnswering(Sub() program.Raise(form.cmdUserProperties, "OnClick"), CType(Sub(dialog As Form)
-                                                                                                     Dim properties As frmUserProperties = CType(dialog, frmUserProperties)
-                                                                                                     loaded = properties.txtPassword.Text
-                                                                                                     properties.txtPassword.Text = "Second4"
-                                                                                                     properties.cmdOK.PerformClick()
-                                                                                                 End Sub, Action(Of Form)))
+        Try
+            program.OnWindowAnswering(Sub() program.Raise(form.cmdUserProperties, "OnClick"), CType(Sub(dialog As Form)
+                                                                                                         Dim properties As frmUserProperties = CType(dialog, frmUserProperties)
+                                                                                                         loaded = properties.txtPassword.Text
+                                                                                                         properties.txtPassword.Text = "Second4"
+                                                                                                         properties.cmdOK.PerformClick()
+                                                                                                     End Sub, Action(Of Form)))
+        Finally
+            program.OnWindow(Sub()
+                                 players.Clear()
+                                 players.AddRange(kept)
+                             End Sub)
+        End Try
 
         Assert.Equal("First3", loaded)
         Assert.Equal("Second4", Decrypted(Users.IniReadValue("dora", "UserPwd")))
+        Assert.Equal("", Users.IniReadValue("dora", "Player"))
+
+        ' A password that does not decrypt here is left to be typed again; the rights still load.
+        ListUser("flo", "Third5")
+        Users.IniWriteValue("flo", "UserPwd", "Zm9yZWlnbg==")
+        Users.IniWriteValue("flo", "UserType", "Admin")
+        Dim admin As Boolean = False
+        program.OnWindowAnswering(Sub() program.Raise(form.cmdUserProperties, "OnClick"), CType(Sub(dialog As Form)
+                                                                                                     Dim properties As frmUserProperties = CType(dialog, frmUserProperties)
+                                                                                                     loaded = properties.txtPassword.Text
+                                                                                                     admin = properties.chkAdmin.Checked
+                                                                                                     properties.cmdCancel.PerformClick()
+                                                                                                 End Sub, Action(Of Form)))
+        Assert.Equal("", loaded)
+        Assert.True(admin)
     End Sub
 
     <Fact>
@@ -144,6 +177,11 @@ Public Class UserAndMailTests
                                         End Sub, Action(Of Form)), Acknowledge,
                                   CType(Sub(dialog As Form)
                                             Dim server As frmMailServer = CType(dialog, frmMailServer)
+                                            server.txtPort.Text = "99999999999"
+                                            server.BeginInvoke(New Action(AddressOf server.OK_Button.PerformClick))
+                                        End Sub, Action(Of Form)), Acknowledge,
+                                  CType(Sub(dialog As Form)
+                                            Dim server As frmMailServer = CType(dialog, frmMailServer)
                                             server.txtPort.Text = "587"
                                             server.txtUsername.Text = "mailer"
                                             server.txtPassword.Text = "Mail7"
@@ -151,7 +189,7 @@ Public Class UserAndMailTests
                                             server.OK_Button.PerformClick()
                                         End Sub, Action(Of Form)))
 
-        Assert.Equal({"Please enter a number"}, shown)
+        Assert.Equal({"Please enter a number", "Please enter a number"}, shown)
         Assert.Equal(587, intPort)
         Assert.Equal("mailer", strUsername)
         Assert.Equal("Mail7", strPassword)
@@ -183,8 +221,8 @@ Public Class UserAndMailTests
                                  form.txtMessage.Text = ""
                              End Sub)
             program.Raise(form.updnEmail, "OnLeave")
-            ' The clock sweeps every 1000 ticks per overdue minute; its count is set to that.
-            program.ClockCount = 30000
+            ' The clock ticks once a second and sweeps once per overdue time; its count is set to that.
+            program.ClockCount = 30 * 60
 
             Dim notice As String = mail.Messages(1).Single()
             Assert.Contains("Subject: Player Response Overdue" & vbLf, notice)
