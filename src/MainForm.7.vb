@@ -24,7 +24,6 @@ Partial Public Class MainForm
             Dim playerInfo As New MachineInformation
             playerInfo = propPlayer.SelectedObject
             selNode = mainServerProcess.GetNodeInfoFromName(mainServerProcess.mMainForm.treeViewNetworkStructure, playerInfo.Name)
-            Dim strOldSchedule As String = mainServerProcess.GetMachineInfo(selNode).Schedule
 
             ' Edits are copied to the tree node only when the node found by name has the same ID,
             ' or, when the ID itself is edited, is the selected node whose machine the grid shows.
@@ -88,8 +87,7 @@ Partial Public Class MainForm
                     SubSchedule = selNode.Schedule
                     Dim SubSchedFile As New SubdivisionScheduleFile
                     SubSchedFile = SubSchedule
-                    ' The node already holds the new schedule: the one before the edit is compared.
-                    If strOldSchedule <> playerInfo.Schedule Then
+                    If SubSchedFile.FileName <> playerInfo.Schedule Then
                         playerInfo.UpdateReady = 1
                     End If
                 End If
