@@ -694,7 +694,8 @@ Partial Public Class MainForm
         Static intCounter As Integer = 0
         ' The timer is off while a tick runs because ShowProgressMessage calls
         ' Application.DoEvents, which could otherwise start another tick inside this one. It is
-        ' switched back on at the end, also when an exception escapes the tick.
+        ' switched back on at the end, also after an error, such as a file still being written,
+        ' which is logged; the next tick tries again.
         SerialTimer.Enabled = False
         Try
             ' "@queue off;" is tested first, so a buffer holding both markers is cleared without
@@ -776,6 +777,8 @@ Partial Public Class MainForm
                 ' The copy in FolderEvents is kept and replaced the next time data.txt appears.
                 File.Delete(FolderSettings & "\data.txt")
             End If
+        Catch ex As Exception
+            SaveLog("An error occurred within the SerialTimer_Tick event: " & ex.Message)
         Finally
             SerialTimer.Enabled = True
         End Try

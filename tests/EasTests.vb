@@ -189,7 +189,13 @@ Public Class EasTests
             UseMailServer()
             Connect(pair)
             Try
-                File.WriteAllLines(FolderSettings & "\EASData.txt", {Alert, "TORNADO WARNING FOR TEST COUNTY", "60"})
+                ' The clock's ticks meet the file while its writer still holds it.
+                Using writing As New StreamWriter(New FileStream(FolderSettings & "\EASData.txt", FileMode.Create, FileAccess.Write, FileShare.None))
+                    writing.WriteLine(Alert)
+                    Threading.Thread.Sleep(2500)
+                    writing.WriteLine("TORNADO WARNING FOR TEST COUNTY")
+                    writing.WriteLine("60")
+                End Using
                 RunningProgram.WaitFor(Function() Not File.Exists(FolderSettings & "\EASData.txt"))
                 Assert.Equal({Alert, "TORNADO WARNING FOR TEST COUNTY", "60"}, Received(alerted, "EASData.txt"))
 
