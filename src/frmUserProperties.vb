@@ -356,9 +356,10 @@ Public Class frmUserProperties
             GetCheckedNodeCount(tvPlayers.Nodes(0))
             strPlayers = strCheckedNodes
             values = New String() {}
-            values = strPlayers.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
-            ' When every player is checked, the list is stored as "all" instead of the names.
-            If values.Length = objServerProcess.cllPlayers.Count Then
+            values = strPlayers.Split(",".ToCharArray())
+            ' When every player is checked, the list is stored as "all" instead of the names. An
+            ' empty list, which splits into one empty name, has no player checked.
+            If strPlayers <> "" And values.Length = objServerProcess.cllPlayers.Count Then
                 strPlayers = "all"
             End If
             If strPlayers.EndsWith(",") Then
