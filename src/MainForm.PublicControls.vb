@@ -1,7 +1,7 @@
 Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
-#Region "NPC"
+#Region "Public controls"
     ''' <summary>
     ''' Public rather than Friend, so code in other assemblies can reach this check box; narrowing
     ''' it to Friend breaks any such caller. Because the field is WithEvents, assigning another
