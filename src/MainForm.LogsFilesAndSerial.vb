@@ -4,11 +4,6 @@ Imports System.Threading
 Imports System.Xml
 Imports System.Xml.XPath
 Imports System.Xml.Serialization
-Imports DalreNor.TalvaZa.MessageLibrary
-Imports DalreNor.TalvaZa.NetworkStructure
-Imports DalreNor.TalvaZa.FileManagement
-Imports DalreNor.TalvaZa.Domain
-Imports DalreNor.TalvaZa.Interfaces
 Imports System.Reflection
 
 Partial Public Class MainForm

@@ -1,8 +1,3 @@
-Imports DalreNor.TalvaZa.Server.PowerPoint
-Imports DalreNor.TalvaZa.Server.Web
-Imports DalreNor.TalvaZa.Server.Word
-Imports DalreNor.TalvaZa.Server.Content
-Imports DalreNor.TalvaZa.Server.W3Ctransitional
 Imports System.IO
 Imports System.Timers
 Imports System.Collections.ObjectModel
