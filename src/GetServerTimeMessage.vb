@@ -12,7 +12,7 @@ Public Class GetServerTimeMessage
     Public Username As String
     Public Hash As String
 
-    Public Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
+    Public Overloads Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
         If xmlReader.MoveToContent = XmlNodeType.Element AndAlso xmlReader.LocalName = "get_server_time" AndAlso xmlReader.NamespaceURI = "http://www.vendor.example" Then
             Dim m As New GetServerTimeMessage
             If m.ReadXml(xmlReader) Then

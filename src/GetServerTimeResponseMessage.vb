@@ -9,7 +9,7 @@ Public Class GetServerTimeResponseMessage
 
     Public Time As String
 
-    Public Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
+    Public Overloads Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
         If xmlReader.MoveToContent = XmlNodeType.Element AndAlso xmlReader.LocalName = "get_server_time_response" AndAlso xmlReader.NamespaceURI = "http://www.vendor.example" Then
             Dim m As New GetServerTimeResponseMessage
             If m.ReadXml(xmlReader) Then

@@ -16,7 +16,7 @@ Public Class GetUpdatePlayerMessage
 	Public Hash As String
        Public UpdatePlayer As New UpdatePlayer
 
-       Public Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
+       Public Overloads Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
            ' A root that is not this message is consumed with its subtree, so the caller's reader
            ' moves past it and Nothing is returned.
            If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "update_player_schedules" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
@@ -101,7 +101,7 @@ Public Class GetUpdatePlayerMessage
    Public Class GetUpdatePlayerResponseMessage
        Inherits Message
 
-       Public Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
+       Public Overloads Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
            If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "update_player_schedules_response" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
                Dim message As New GetUpdatePlayerResponseMessage()
                If message.ReadXml(xmlReader) Then
@@ -233,7 +233,7 @@ Public Class GetUpdatePlayerMessage
        Public Alert As String
        Public Dwell As String
 
-	Public Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
+	Public Overloads Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
 		If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "send_player_alerts" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
 			Dim message As New GetPlayerAlertMessage()
 			If message.ReadXml(xmlReader) Then
@@ -322,7 +322,7 @@ Public Class GetPlayerAlertResponseMessage
 
        Public AlertPlayerList As PlayerAlertStatus = Nothing
 
-	Public Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
+	Public Overloads Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
 		If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "send_player_alerts_response" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
 			Dim message As New GetPlayerAlertResponseMessage()
 			If message.ReadXml(xmlReader) Then
@@ -379,7 +379,7 @@ End Class
 
        Public AlertPlayerList As PlayerAlertStatus = Nothing
 
-       Public Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
+       Public Overloads Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
            If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "get_player_alert_status" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
                Dim message As New GetPlayerAlertStatusMessage()
                If message.ReadXml(xmlReader) Then
@@ -433,7 +433,7 @@ End Class
 
        Public AlertPlayerList As PlayerAlertStatus = Nothing
 
-       Public Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
+       Public Overloads Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
            If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "get_player_alert_status_response" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
                Dim message As New GetPlayerAlertStatusResponseMessage()
                If message.ReadXml(xmlReader) Then
@@ -613,7 +613,7 @@ End Class
 
        Public PlayerList As New PlayerAlert
 
-       Public Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
+       Public Overloads Shared Function CreateFromXml(ByVal xmlReader As XmlReader) As Message
            If (xmlReader.MoveToContent() = XmlNodeType.Element AndAlso xmlReader.LocalName = "send_monitor_control" AndAlso xmlReader.NamespaceURI = "http://www.dalrenor.com") Then
                Dim message As New GetMonitorControlStatusMessage()
                If message.ReadXml(xmlReader) Then
