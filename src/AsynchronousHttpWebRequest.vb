@@ -124,7 +124,7 @@ Class AsynchronousHttpWebRequest
                 allDone.Reset()
 
                 ' Call Class as a parameter to RespCallBack
-                Dim result As IAsyncResult = CType(request.BeginGetResponse(New AsyncCallback(AddressOf RespCallback), myRequestState), IAsyncResult)
+                Dim result As IAsyncResult = request.BeginGetResponse(New AsyncCallback(AddressOf RespCallback), myRequestState)
 
                 ThreadPool.RegisterWaitForSingleObject(result.AsyncWaitHandle, New WaitOrTimerCallback(AddressOf TimeoutCallback), request, aw.DefaultTimeout, True)
 
@@ -165,7 +165,7 @@ Class AsynchronousHttpWebRequest
             myRequestState.streamResponse = responseStream
 
             ' Begin the Reading of the contents of the HTML page and print it to the console.
-            Dim asynchronousInputRead As IAsyncResult = DirectCast(responseStream.BeginRead(myRequestState.BufferRead, 0, 1024, AddressOf ReadCallBack, myRequestState), IAsyncResult)
+            Dim asynchronousInputRead As IAsyncResult = responseStream.BeginRead(myRequestState.BufferRead, 0, 1024, AddressOf ReadCallBack, myRequestState)
             Return
         Catch e As WebException
             Console.WriteLine(vbLf + "RespCallback Exception raised!")

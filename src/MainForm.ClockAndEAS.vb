@@ -529,8 +529,8 @@ Partial Public Class MainForm
       mail = New System.Net.Mail.MailMessage
       mail.From = New System.Net.Mail.MailAddress(txtFrom.Text)
 
-      If txtTo.Text.ToString <> "" Then
-         mailTo = txtTo.Text.ToString
+      If txtTo.Text <> "" Then
+         mailTo = txtTo.Text
          If mailTo <> "" Then
             Dim arrMailTo() As String
             ' Recipients are separated by ";".

@@ -198,8 +198,8 @@ Partial Public Class MainForm
                 Dim selectedNodeInfo As NetworkSubdivision = TryCast(selNode.Tag, NetworkSubdivision)
                 Me.selectedNodeInfo = selectedNodeInfo
                 Dim playerInfo As MachineInformation = mainServerProcess.GetMachineInfo(selectedNodeInfo)
-                AddToolStripMenuItem.Text = "Add player to " & treeViewNetworkStructure.SelectedNode.Text.ToString
-                AddDivisionToolStripMenuItem.Text = "Add division to " & treeViewNetworkStructure.SelectedNode.Text.ToString
+                AddToolStripMenuItem.Text = "Add player to " & treeViewNetworkStructure.SelectedNode.Text
+                AddDivisionToolStripMenuItem.Text = "Add division to " & treeViewNetworkStructure.SelectedNode.Text
 
 
 

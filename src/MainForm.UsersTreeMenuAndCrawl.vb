@@ -563,7 +563,7 @@ Partial Public Class MainForm
     Private Sub MoveToAnotherDivisionToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MoveToAnotherDivisionToolStripMenuItem.Click
         Dim frmMvDivision As New frmSelectDivision
         intIndex = treeViewNetworkStructure.SelectedNode.Index
-        frmMvDivision.Text = "Move " & treeViewNetworkStructure.SelectedNode.Text.ToString & " To Another Division"
+        frmMvDivision.Text = "Move " & treeViewNetworkStructure.SelectedNode.Text & " To Another Division"
         'Set the position of control to center of visible screen
         frmMvDivision.StartPosition = FormStartPosition.CenterScreen
         frmMvDivision.ShowDialog()

@@ -2315,7 +2315,7 @@ L0:
                     Call SaveLog("An error occurred in subReadPlayerINI: " & ex.Message)
                 Finally
                     If Not sdr Is Nothing Then
-                        CType(sdr, IDisposable).Dispose()
+                        sdr.Dispose()
                     End If
                 End Try
             End If
@@ -2348,10 +2348,10 @@ L0:
                                     mailMsg.From = New MailAddress(mMainForm.txtFrom.Text)
                                     Dim to1 As String
 
-                                    If mMainForm.txtTo.Text.ToString = "" Then
+                                    If mMainForm.txtTo.Text = "" Then
                                     Else
                                         'split the string on ";" and add to multiple addresses
-                                        to1 = mMainForm.txtTo.Text.ToString
+                                        to1 = mMainForm.txtTo.Text
 
                                         If to1 = "" Then
                                         Else
@@ -2363,15 +2363,15 @@ L0:
                                             Next
                                         End If
                                     End If
-                                    If mMainForm.txtSubject.Text.ToString = "" Then
+                                    If mMainForm.txtSubject.Text = "" Then
                                         mailMsg.Subject = "Player Response Overdue"
                                     Else
-                                        mailMsg.Subject = mMainForm.txtSubject.Text.ToString
+                                        mailMsg.Subject = mMainForm.txtSubject.Text
                                     End If
-                                    If mMainForm.txtMessage.Text.ToString = "" Then
+                                    If mMainForm.txtMessage.Text = "" Then
                                         mailMsg.Body = "Player " & id & " has not checked in for over " & intDiff.ToString & " minutes beyond the expected time."
                                     Else
-                                        mailMsg.Body = mMainForm.txtMessage.Text.ToString
+                                        mailMsg.Body = mMainForm.txtMessage.Text
                                     End If
 
                                     ' Init SmtpClient and send
@@ -2514,7 +2514,7 @@ L0:
                 Return Nothing
             Finally
                 If Not sdr Is Nothing Then
-                    CType(sdr, IDisposable).Dispose()
+                    sdr.Dispose()
                 End If
             End Try
         End If
@@ -2587,7 +2587,7 @@ L0:
                 Return Nothing
             Finally
                 If Not sdr Is Nothing Then
-                    CType(sdr, IDisposable).Dispose()
+                    sdr.Dispose()
                 End If
             End Try
         End If
@@ -2649,7 +2649,7 @@ L0:
                 Return subdivision
             Finally
                 If Not sdr Is Nothing Then
-                    CType(sdr, IDisposable).Dispose()
+                    sdr.Dispose()
                 End If
             End Try
         End If
@@ -2710,7 +2710,7 @@ L0:
                 Return Nothing
             Finally
                 If Not sdr Is Nothing Then
-                    CType(sdr, IDisposable).Dispose()
+                    sdr.Dispose()
                 End If
             End Try
         Else
@@ -3084,7 +3084,7 @@ L0:
                 Return Nothing
             Finally
                 If Not sdr Is Nothing Then
-                    CType(sdr, IDisposable).Dispose()
+                    sdr.Dispose()
                 End If
             End Try
         End If
@@ -3175,7 +3175,7 @@ L0:
                 Return Nothing
             Finally
                 If Not sdr Is Nothing Then
-                    CType(sdr, IDisposable).Dispose()
+                    sdr.Dispose()
                 End If
             End Try
         End If
