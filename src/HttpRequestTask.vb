@@ -88,8 +88,8 @@ Class HttpRequestTask
         Dim strPassword As String = String.Empty
         strFile = FolderWebData & "Userlogin.ini"
         If File.Exists(strFile) Then
-            Using FileName As New StreamReader(strFile)
-                strTestLine = FileName.ReadLine()
+            Using loginReader As New StreamReader(strFile)
+                strTestLine = loginReader.ReadLine()
                 ' Read until the end of the file.
                 While strTestLine IsNot Nothing    ' While End of File has not been reached 
                     If InStr(strTestLine, "=") > 0 Then
@@ -108,7 +108,7 @@ Class HttpRequestTask
                             Case Else
                         End Select
                     End If
-                    strTestLine = FileName.ReadLine()
+                    strTestLine = loginReader.ReadLine()
                 End While
             End Using
         End If

@@ -448,7 +448,6 @@ Partial Public Class MainForm
       Dim EASdata() As String
       Dim EASdata_UDTM() As String
       Dim Index As Integer
-      Dim showString As String
       Dim Temp As String
       Dim Temp_UDTM As String
       Dim Temp_Subject As String = ""
@@ -551,12 +550,9 @@ Partial Public Class MainForm
 
    Private Sub saveEvents()
       Dim sFile As String
-      Dim bb As Boolean
       Dim strEvent As String
 
       sFile = FolderSettings & "\" & "data.txt"
-
-      bb = File.Exists(sFile)
 
       Dim strTs As String
 
@@ -611,16 +607,10 @@ Partial Public Class MainForm
       sFile = FolderSettings & "\" & "data.txt"
 
       On Error Resume Next
-      Dim bb As Boolean
-      Dim ss As String
-      bb = File.Exists(FolderSettings)
 
       If File.Exists(sFile) Then
 
-
-         ss = sFile
-
-         subLoadEvents(ss, bLoaded)
+         subLoadEvents(sFile, bLoaded)
 
          'Load AcceptableEvents
          subLoadEvents(FolderApplication & "\Events\Main.ini", bLoaded)
@@ -628,7 +618,7 @@ Partial Public Class MainForm
          Dim strLine As String
          Dim sr As StreamReader
 
-         sr = File.OpenText(ss)
+         sr = File.OpenText(sFile)
          strLine = sr.ReadLine
          Dim bOn As Boolean = False
          While Not strLine Is Nothing

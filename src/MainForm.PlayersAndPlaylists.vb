@@ -347,16 +347,16 @@ Partial Public Class MainForm
                             subdivisionInfo.UpdateReady = playerInfo.UpdateReady
                             subdivisionInfo.UpdateTime = playerInfo.UpdateTime
                             subdivisionInfo.UploadFrequency = playerInfo.UploadFrequency
-                            Dim png As New SubdivisionScheduleFile
-                            png.FileName = playerInfo.Schedule
-                            subdivisionInfo.Schedule = png
-                            Dim pet As New SubdivisionEASSettings
+                            Dim scheduleFile As New SubdivisionScheduleFile
+                            scheduleFile.FileName = playerInfo.Schedule
+                            subdivisionInfo.Schedule = scheduleFile
+                            Dim easSettings As New SubdivisionEASSettings
                             If playerInfo.EASAvailable Then
-                                pet.Available = "1"
+                                easSettings.Available = "1"
                             Else
-                                pet.Available = "0"
+                                easSettings.Available = "0"
                             End If
-                            subdivisionInfo.EASSettings = pet
+                            subdivisionInfo.EASSettings = easSettings
                             mainServerProcess.AddChildToNetwork(rootSubdivision, subdivisionInfo)
                             SaveLog(strPlayer & " was added to the network via AutoSense")
                             ' A machine ID with three dot-separated parts, such as
@@ -430,11 +430,11 @@ Partial Public Class MainForm
     Private Sub subUpdatePlaylistInfo(ByVal subdivision As NetworkSubdivision)
         ' Walks the tree depth-first; only leaves, meaning divisions without subdivisions, are
         ' refreshed.
-        For Each divdiv In subdivision.Subdivisions
-            If divdiv.Subdivisions.Count = 0 Then
-                divdiv = mainServerProcess.subGetPlaylistsInfo(divdiv)
+        For Each childSubdivision In subdivision.Subdivisions
+            If childSubdivision.Subdivisions.Count = 0 Then
+                childSubdivision = mainServerProcess.subGetPlaylistsInfo(childSubdivision)
             Else
-                subUpdatePlaylistInfo(divdiv)
+                subUpdatePlaylistInfo(childSubdivision)
             End If
         Next
 
@@ -442,11 +442,11 @@ Partial Public Class MainForm
     Private Sub subMergeSets(ByVal strPlayerName As String, ByVal strPlaylist As String)
         Dim ReadFlag As Boolean = False
         Dim treePlayer As TreeNode = GetNode(strPlayerName, treeViewNetworkStructure.Nodes)
-        Dim divdiv As NetworkSubdivision
+        Dim playerSubdivision As NetworkSubdivision
         Dim strMachineID As String
-        divdiv = mainServerProcess.GetNodeInfoFromName(treeViewNetworkStructure, strPlayerName)
-        strMachineID = mainServerProcess.GetMachineSchedule(divdiv.MachineID)
-        divdiv = mainServerProcess.subGetPlaylistsInfo(divdiv)
+        playerSubdivision = mainServerProcess.GetNodeInfoFromName(treeViewNetworkStructure, strPlayerName)
+        strMachineID = mainServerProcess.GetMachineSchedule(playerSubdivision.MachineID)
+        playerSubdivision = mainServerProcess.subGetPlaylistsInfo(playerSubdivision)
         ' The set names come back as one comma-separated string.
         Dim strAllSetNames As String = subGetSetNames(strMachineID) 'gets set names in schedule for machine
         Dim strAllSetArray As String() = Split(strAllSetNames, ",")
@@ -527,7 +527,7 @@ Partial Public Class MainForm
                 ReadFlag = False ' stop reading lines, next 
                 ' With Shuffle on, the text from the first pass is replaced by the line-by-line
                 ' copy in random order. That copy has no section headers, "Layer=" or "On=" lines.
-                If divdiv.Playlists.Shuffle Then
+                If playerSubdivision.Playlists.Shuffle Then
                     strContent = subShuffleLines(strAllContent)
                 End If
                 ' The target is the schedule's set of this name in FolderSets. It is copied line
@@ -576,9 +576,9 @@ Partial Public Class MainForm
 
         ' Runs after the Try, so the playlist is recorded and the player flagged for update only
         ' when the merge ended without an error.
-        subSetCurrentPlaylist(divdiv, strPlaylist)
-        divdiv.UpdateReady = 1
-        Dim mInfo As MachineInformation = mainServerProcess.GetMachineInfoByID(divdiv.MachineID)
+        subSetCurrentPlaylist(playerSubdivision, strPlaylist)
+        playerSubdivision.UpdateReady = 1
+        Dim mInfo As MachineInformation = mainServerProcess.GetMachineInfoByID(playerSubdivision.MachineID)
         mInfo.UpdateReady = 1
         mainServerProcess.subChangePlayerINI(mInfo)
 

@@ -620,7 +620,7 @@ Partial Public Class MainForm
         Dim strCombine As String
         ' Only CR LF pairs become backticks, which keeps the whole message on the second line of
         ' the file. The file always has three lines: the command string, the message, then "9999".
-        Dim Line1A As String = Replace(txtMessage.Text, vbCrLf, "`")
+        Dim strMessageLine As String = Replace(txtMessage.Text, vbCrLf, "`")
         Line3 = "9999"
         Line1 = "@INIT QUEUE;@begin,91;@bkcol,9;@end;@begin,92;@bkcol,9;@chcol,16;@pfont,2;@crawl position,40;@crawl size 40;@floff;"
         Line2 = "@end;@pc,92;@med;@enqueue,91,1,1;@queue on;"
@@ -632,7 +632,7 @@ Partial Public Class MainForm
         ' message.
         StreamWriter = System.IO.File.CreateText(MXEASDataFile)
         StreamWriter.WriteLine(Trim(strCombine))
-        StreamWriter.WriteLine(Trim(Line1A))
+        StreamWriter.WriteLine(Trim(strMessageLine))
         StreamWriter.WriteLine(Trim(Line3))
         StreamWriter.Close()
     End Sub

@@ -340,16 +340,16 @@ Public Class GetPlayerAlertResponseMessage
 	Public Overrides Function WriteXml(ByVal xmlWriter As XmlWriter) As Boolean
 		xmlWriter.WriteStartElement("GARVATRO", "send_player_alerts_response", "http://www.dalrenor.com")
 
-           Dim lClDic As New Dictionary(Of String, String)
+           Dim dictStatuses As Dictionary(Of String, String)
            ' Entries come from the shared MainForm.cllAlertPlayerStatus dictionary at write time,
            ' not from AlertPlayerList. When it is Nothing, an empty response element is written.
-           lClDic = MainForm.cllAlertPlayerStatus
+           dictStatuses = MainForm.cllAlertPlayerStatus
 
-           If lClDic IsNot Nothing Then
+           If dictStatuses IsNot Nothing Then
                ' One player element is written per entry, with the key as name and the value as
                ' status. The order follows the dictionary's enumeration, which is not a defined
                ' order.
-               For Each kvp As KeyValuePair(Of String, String) In lClDic
+               For Each kvp As KeyValuePair(Of String, String) In dictStatuses
                    xmlWriter.WriteStartElement("player")
                    xmlWriter.WriteElementString("name", kvp.Key)
                    xmlWriter.WriteElementString("status", kvp.Value)
@@ -397,12 +397,12 @@ End Class
        Public Overrides Function WriteXml(ByVal xmlWriter As XmlWriter) As Boolean
            xmlWriter.WriteStartElement("GARVATRO", "get_player_alert_status", "http://www.dalrenor.com")
 
-           Dim lClDic As New Dictionary(Of String, String)
+           Dim dictStatuses As Dictionary(Of String, String)
            ' Writes the same player list as the send_player_alerts_response body.
-           lClDic = MainForm.cllAlertPlayerStatus
+           dictStatuses = MainForm.cllAlertPlayerStatus
 
-           If lClDic IsNot Nothing Then
-               For Each kvp As KeyValuePair(Of String, String) In lClDic
+           If dictStatuses IsNot Nothing Then
+               For Each kvp As KeyValuePair(Of String, String) In dictStatuses
                    xmlWriter.WriteStartElement("player")
                    xmlWriter.WriteElementString("name", kvp.Key)
                    xmlWriter.WriteElementString("status", kvp.Value)
@@ -451,12 +451,12 @@ End Class
        Public Overrides Function WriteXml(ByVal xmlWriter As XmlWriter) As Boolean
            xmlWriter.WriteStartElement("GARVATRO", "get_player_alert_status_response", "http://www.dalrenor.com")
 
-           Dim lClDic As New Dictionary(Of String, String)
+           Dim dictStatuses As Dictionary(Of String, String)
            ' Writes the same player list as the send_player_alerts_response body.
-           lClDic = MainForm.cllAlertPlayerStatus
+           dictStatuses = MainForm.cllAlertPlayerStatus
 
-           If lClDic IsNot Nothing Then
-               For Each kvp As KeyValuePair(Of String, String) In lClDic
+           If dictStatuses IsNot Nothing Then
+               For Each kvp As KeyValuePair(Of String, String) In dictStatuses
                    xmlWriter.WriteStartElement("player")
                    xmlWriter.WriteElementString("name", kvp.Key)
                    xmlWriter.WriteElementString("status", kvp.Value)

@@ -235,10 +235,10 @@ Friend Class ServerProcess
             xmlSettings.IndentChars = ("  ")
             objXmlWriter = System.Xml.XmlWriter.Create(objStream, xmlSettings)
             If objXmlWriter IsNot Nothing Then
-                Dim pp As New PushPlayerLogMessage
-                pp.LogMsg = "I am one player!"
+                Dim pushLogMessage As New PushPlayerLogMessage
+                pushLogMessage.LogMsg = "I am one player!"
                 Dim sm As New SoapMessage
-                sm.MessageInfo = pp
+                sm.MessageInfo = pushLogMessage
                 Dim success As Boolean
                 success = sm.WriteXml(objXmlWriter)
                 objXmlWriter.Close()
@@ -1224,13 +1224,13 @@ Friend Class ServerProcess
             ElseIf TypeOf sMessage Is GetNetworkStructureMessage Then
                 Call SaveLog("Receive GetNetworkStructureMessage request from remote unit")
 
-                Dim getapitchmessage As GetNetworkStructureMessage = TryCast(sMessage, GetNetworkStructureMessage)
-                mBackgroundWorker.ReportProgress(0, getapitchmessage)
+                Dim networkStructureRequest As GetNetworkStructureMessage = TryCast(sMessage, GetNetworkStructureMessage)
+                mBackgroundWorker.ReportProgress(0, networkStructureRequest)
 
-                Dim getNetworksturctureMessage As New GetNetworkStructureResponseMessage
-                getNetworksturctureMessage.NetworkStructure = mNetworkStructure
+                Dim getNetworkStructureResponse As New GetNetworkStructureResponseMessage
+                getNetworkStructureResponse.NetworkStructure = mNetworkStructure
 
-                HandleMessage = getNetworksturctureMessage
+                HandleMessage = getNetworkStructureResponse
                 Call SaveLog("Send back GetNetworkStructureResponseMessage")
 
             ElseIf TypeOf sMessage Is SetNetworkStructureMessage Then
@@ -1703,8 +1703,8 @@ L0:
 
                 If subdivision.Player.Update IsNot Nothing Then
                     If TypeOf subdivision.Player.Update Is PlayerUpdateDailyTime Then
-                        Dim pU As PlayerUpdateDailyTime = TryCast(subdivision.Player.Update, PlayerUpdateDailyTime)
-                        GetMachineInfo.unitUpdateTime = pU.CheckInTime
+                        Dim dailyTime As PlayerUpdateDailyTime = TryCast(subdivision.Player.Update, PlayerUpdateDailyTime)
+                        GetMachineInfo.unitUpdateTime = dailyTime.CheckInTime
                         If GetMachineInfo.UpdateTime <> "" Then
                             Call subDailyUpdateLog(subdivision.UpdateReady, subdivision.LastCheckInTime, subdivision.UpdateTime, subdivision.UploadFrequency, GetMachineInfo.ID)
                         End If
@@ -2346,17 +2346,17 @@ L0:
 
                                     Dim mailMsg As New MailMessage()
                                     mailMsg.From = New MailAddress(mMainForm.txtFrom.Text)
-                                    Dim to1 As String
+                                    Dim strTo As String
 
                                     If mMainForm.txtTo.Text = "" Then
                                     Else
                                         'split the string on ";" and add to multiple addresses
-                                        to1 = mMainForm.txtTo.Text
+                                        strTo = mMainForm.txtTo.Text
 
-                                        If to1 = "" Then
+                                        If strTo = "" Then
                                         Else
                                             Dim MAddresses() As String
-                                            MAddresses = Split(to1, ";")
+                                            MAddresses = Split(strTo, ";")
                                             Dim i As Integer
                                             For i = 0 To MAddresses.Length - 1
                                                 mailMsg.To.Add(MAddresses(i).ToString)
@@ -2948,7 +2948,7 @@ L0:
         Try
             Dim strPlaylistList As String = String.Empty
             Dim blnPlaylistSharing As Boolean
-            Dim plalist As SubdivisionPlaylists
+            Dim newPlaylists As SubdivisionPlaylists
             If Not subdivision Is Nothing Then
                 For Each sub1 In subdivision.Subdivisions
                     If sub1.Subdivisions.Count = 0 Then
@@ -2964,9 +2964,9 @@ L0:
                         End If
 
                         If sub1.Playlists Is Nothing Then
-                            plalist = New SubdivisionPlaylists
-                            plalist.Playlists = sub1.Name
-                            sub1.Playlists = plalist
+                            newPlaylists = New SubdivisionPlaylists
+                            newPlaylists.Playlists = sub1.Name
+                            sub1.Playlists = newPlaylists
                         End If
 
                         If blnSharing Then
