@@ -62,12 +62,12 @@ Module ModFunctions
         On Error Resume Next
         Dim dir As FTPdirectory
         Dim sourceDir As FTPdirectory
-        Dim thefile As FTPclient
+        Dim client As FTPclient
         Dim theFI As FTPfileInfo
         ' Uses FTPUserID and FTPPassword, so InitializeFoldersAndPaths must have run first.
-        thefile = New FTPclient(serverIP, FTPUserID, FTPPassword)
+        client = New FTPclient(serverIP, FTPUserID, FTPPassword)
         SaveLog("Download folder: " & sourceFolderName)
-        dir = thefile.ListDirectoryDetail(sourceFolderName)
+        dir = client.ListDirectoryDetail(sourceFolderName)
         sourceDir = dir.GetFiles("")
 
         If (Not FileIO.FileSystem.DirectoryExists(localFolderName)) Then
@@ -79,7 +79,7 @@ Module ModFunctions
         For Each theFI In sourceDir
             ' Only bare names are downloaded, so every file lands directly in localFolderName.
             If (IsPlainFileName(theFI.Filename)) Then
-                thefile.Download(theFI, localFolderName & "\" & theFI.Filename, True)
+                client.Download(theFI, localFolderName & "\" & theFI.Filename, True)
                 SaveLog("Download file: " & theFI.Filename)
             Else
                 SaveLog("Skip file: " & theFI.Filename)
@@ -93,36 +93,36 @@ Module ModFunctions
 
         Dim dir As FTPdirectory
         Dim sourceDir As FTPdirectory
-        Dim thefile As FTPclient
+        Dim client As FTPclient
         Dim s As String
         Dim theFI As FTPfileInfo
-        thefile = New FTPclient("192.168.1.156", "EIZServer", "FTP_PASSWORD")
+        client = New FTPclient("192.168.1.156", "EIZServer", "FTP_PASSWORD")
 
         'Download file
-        thefile.Download("/pub/ftpfile.bin", "C:\test\ftp\ftpfile.bin", True)
+        client.Download("/pub/ftpfile.bin", "C:\test\ftp\ftpfile.bin", True)
 
         'Upload file
-        thefile.Upload("c:\test\ftp\upload.exe", "/pub/upload.exe", 100000)
+        client.Upload("c:\test\ftp\upload.exe", "/pub/upload.exe", 100000)
 
         'Others
         Dim res As Boolean
-        If (thefile.FtpFileExists("/pub/upload.exe")) Then
-            res = thefile.FtpRename("/pub/upload.exe", "/pub/newname.exe")
-            res = thefile.FtpDelete("/pub/newname.exe")
+        If (client.FtpFileExists("/pub/upload.exe")) Then
+            res = client.FtpRename("/pub/upload.exe", "/pub/newname.exe")
+            res = client.FtpDelete("/pub/newname.exe")
         End If
 
-        Dim names As List(Of String) = thefile.ListDirectory("/")
+        Dim names As List(Of String) = client.ListDirectory("/")
         Console.WriteLine("Directory listing of /")
         For Each s In names
             Console.WriteLine(s)
         Next
 
-        dir = thefile.ListDirectoryDetail("/pub/")
+        dir = client.ListDirectoryDetail("/pub/")
         sourceDir = dir.GetFiles("")
 
         For Each theFI In sourceDir
             If (IsPlainFileName(theFI.Filename)) Then
-                thefile.Download(theFI, "C:\test\ftp\" & theFI.Filename, True)
+                client.Download(theFI, "C:\test\ftp\" & theFI.Filename, True)
             End If
         Next
     End Sub
@@ -146,7 +146,7 @@ Module ModFunctions
     Public Function CreateFolder(ByVal path As String) As Boolean
         Try
             If Not System.IO.Directory.Exists(path) Then
-                Dim newDir As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(path)
+                System.IO.Directory.CreateDirectory(path)
                 Return True
             End If
         Catch
