@@ -1908,9 +1908,9 @@ L0:
 #Region "Get Networkstructure info"
 
     Public Function GetSubdivisionByID(ByVal CheckID As String) As NetworkSubdivision
-        Dim suGetSubdivision As NetworkSubdivision = Nothing
-        GetNodeInfoByID(CheckID, suGetSubdivision)
-        Return suGetSubdivision
+        Dim subdivision As NetworkSubdivision = Nothing
+        GetNodeInfoByID(CheckID, subdivision)
+        Return subdivision
     End Function
 
     Public Function GetMachineInfoByID(ByVal CheckID As String) As MachineInformation
@@ -2009,10 +2009,10 @@ L0:
         End Try
 
         Dim subdivisionParentName, strServerIP As String
-        Dim suNode As MachineInformation
+        Dim parentInfo As MachineInformation
         subdivisionParentName = GetBeforeTokenStr(CheckID, ".")
-        suNode = GetMachineInfoByID(subdivisionParentName)
-        strServerIP = suNode.unitAddress
+        parentInfo = GetMachineInfoByID(subdivisionParentName)
+        strServerIP = parentInfo.unitAddress
         Call SaveLog("serverIP of " & CheckID & ": " & strServerIP)
         If strServerIP = "" And InStr(subdivisionParentName, ".") > 0 Then
             strServerIP = GetServerIP(subdivisionParentName)

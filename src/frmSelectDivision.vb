@@ -145,10 +145,10 @@ Public Class frmSelectDivision
             If strMovedNodeID = strOriginalParentID Then Exit Try
             'Do nothing
 
-            Dim strCanvasPlayerID As String
-            strCanvasPlayerID = Me.Text.Substring(4, Me.Text.LastIndexOf(" To ") - 4)
+            Dim strMovedName As String
+            strMovedName = Me.Text.Substring(4, Me.Text.LastIndexOf(" To ") - 4)
             Dim NewSubdivision As NetworkSubdivision
-            NewSubdivision = objServerProcess.GetSubdivisionByID(strOriginalParentID & "." & Trim(strCanvasPlayerID))
+            NewSubdivision = objServerProcess.GetSubdivisionByID(strOriginalParentID & "." & Trim(strMovedName))
 
             ' The new ID is the chosen division's path plus the player name: "Root.West" and
             ' "Lobby" give "Root.West.Lobby".
@@ -160,7 +160,7 @@ Public Class frmSelectDivision
 
             ' The settings file is located by the old ID, e.g. "Root.East.Lobby", and gets the new
             ' location written into it.
-            Dim strNewID As String = strOriginalParentID & "." & Trim(strCanvasPlayerID)
+            Dim strNewID As String = strOriginalParentID & "." & Trim(strMovedName)
             subEditPlayerINI(strNewID)
 
             objServerProcess.subAddNodeToTreeView(objServerProcess.mMainForm.treeViewNetworkStructure, strNewPlayerID, False) 'Adds new node to treeview structure
